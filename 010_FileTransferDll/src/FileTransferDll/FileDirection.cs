@@ -1,0 +1,11 @@
+using System.Net.Sockets;
+
+namespace FileTransferDll
+{
+	public enum FileDirection
+	{
+		NONE,
+		SEND,
+		RECV
+	}
+}

@@ -1,0 +1,49 @@
+using System.Management;
+
+using System.Net;	//IPAddress class
+using System.Net.NetworkInformation;	//NetworkInterface class
+
+namespace InventoryDllTest {
+/// <summary>
+/// Names of network adapter fields. They cover both adapter properties and IP configuration values
+/// such as DHCP, DNS and WINS settings.
+/// </summary>
+public enum EInventoryItem_NETWORKADAPTER {
+	NONE,
+	TYPE,
+	AVAILABILITY,
+	CAPTION,
+	DATABASEPATH,
+	DEFAULTGATEWAY,
+	DESCRIPTION,
+	DHCPENABLED,
+	DHCPLEASEEXPIRES,
+	DHCPLEASEOBTAINED,
+	DHCPSERVER,
+	DNSDOMAIN,
+	DNSENABLEDFORWINSRESOLUTION,
+	DNSHOSTNAME,
+	IPENABLED,
+	IPFILTERENABLED,
+	IPPORTENABLED,
+	USEZEROCONFIGURATION,
+	IPXENABLED,
+	SERVICENAME,
+	TCPIPNETBIOSOPTION,
+	TCPNUMBEROFCONNECTIONS,
+	WINSENABLELMHOSTLOOKUP,
+	WINSPRIMARYSERVER,
+	WINSSECONDARYSERVER,
+	IPADDRESS,
+	IPSUBNET,
+	DEVICEID,
+	MACADDRESS,
+	MANUFACTURER,
+	MAXSPEED,
+	NAME,
+	NETCONID,
+	NETCONSTATUS,
+	SPEED,
+	STATUS
+};
+} //end namespace

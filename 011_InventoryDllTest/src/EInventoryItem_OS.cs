@@ -1,0 +1,45 @@
+using System.Management;
+
+
+namespace InventoryDllTest {
+/// <summary>
+/// Names of operating system fields. If a key is matched by name, a rename here changes which key
+/// it accepts.
+/// </summary>
+public enum EInventoryItem_OS {
+	NONE,
+	BOOTDEVICE,
+	BUILDNUMBER,
+	BUILDTYPE,
+	CAPTION,
+	CODESET,
+	COUNTRYCODE,
+	TIMEZONE,
+	DISTRIBUTED,
+	FOREGROUNDAPPBOOST,
+	FREEPHYSICALMEMORY,
+	FREEVIRTUALMEMORY,
+	LASTBOOT,
+	DATETIME,
+	LOCALE,
+	MANUFACTURER,
+	MAXPROCESSES,
+	NAME,
+	NUMBEROFLICENSEDUSERS,
+	NUMBEROFPROCESSES,
+	NUMBEROFUSERS,
+	ORGANIZATION,
+	OSLANGUAGE,
+	OSTYPE,
+	REGUSER,
+	SERIALNUMBER,
+	SERVICEPACKMAJOR,
+	SERVICEPACKMINOR,
+	STATUS,
+	SYSTEMDEVICE,
+	SYSTEMDIRECTORY,
+	VERSION,
+	WINDOWSDIRECTORY,
+	OSSUITE
+};
+} //end namespace

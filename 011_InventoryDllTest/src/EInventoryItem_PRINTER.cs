@@ -1,0 +1,46 @@
+using System.Management;
+
+
+namespace InventoryDllTest {
+/// <summary>
+/// Names of printer fields. These include the printer attribute flags and the device settings.
+/// </summary>
+public enum EInventoryItem_PRINTER {
+	NONE,
+	AVAILABILITY,
+	DEVICEID,
+	DRIVERNAME,
+	NAME,
+	NETWORK,
+	PORTNAME,
+	PRINTERSTATUS,
+	PRINTPROCESSOR,
+	SERVERNAME,
+	QUEUED,
+	SENTDIRECT,
+	DEFAULTPRINTER,
+	SHARED,
+	HIDDEN,
+	LOCAL,
+	ENABLEDEVQ,
+	KEEPPRINTEDJOBS,
+	DOCOMPLETEFIRST,
+	WORKOFFLINE,
+	ENABLEBIDI,
+	RAWONLY,
+	PUBLISHED,
+	COLLATE,
+	COLOUR,
+	DRIVERVERSION,
+	DUPLEX,
+	HORIZONTALRESOLUTION,
+	VERTICALRESOLUTION,
+	ICMINTENT,
+	ICMMETHOD,
+	MEDIATYPE,
+	ORIENTATION,
+	PAPERSIZE,
+	SCALE,
+	TRUETYPEOPTION
+};
+} //end namespace

@@ -1,0 +1,29 @@
+using System.Management;
+
+
+namespace InventoryDllTest {
+/// <summary>
+/// Names of video adapter fields.
+/// </summary>
+public enum EInventoryItem_VIDEOADAPTER {
+	NONE,
+	ADAPTERDACTYPE,
+	ADAPTERRAM,
+	AVAILABILITY,
+	CURRENTREFRESHRATE,
+	DESCRIPTION,
+	DEVICEID,
+	DRIVERDATE,
+	DRIVERVERSION,
+	MAXREFRESHRATE,
+	MINREFRESHRATE,
+	MONOCHROME,
+	NAME,
+	PROTOCOLSUPPORTED,
+	STATUS,
+	VIDEOARCHITECTURE,
+	VIDEOMEMORYTYPE,
+	VIDEOMODEDESCRIPTION,
+	VIDEOPROCESSOR
+};
+} //end namespace

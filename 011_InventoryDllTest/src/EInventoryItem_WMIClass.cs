@@ -1,0 +1,44 @@
+using System.Management;
+
+
+namespace InventoryDllTest {
+/// <summary>
+/// Device class names. Their ToString text, such as BATTERY, is written into the name attributes of
+/// the XML nodes.
+/// </summary>
+public enum EInventoryItem_WMIClass {
+	NONE,
+	BASEBOARD,
+	BATTERY,
+	BIOS,
+	CDROM,
+	COMPUTERSYSTEM,
+	DISKDRIVE,
+	DISPLAY,
+	FAN,
+	HEATPIPE,
+	IDECONTROLLER,
+	IEEE1394CONTROLLER,
+	IRDEVICE,
+	KEYBOARD,
+	MEMORY,
+	NETWORKADAPTER,
+	OS,
+	PARALLELPORT,
+	PCMCIA,
+	POINTINGDEVICE,
+	PORTABLEBATTERY,
+	PORTCONNECTOR,
+	POTSMODEM,
+	PRINTER,
+	PROCESSOR,
+	PRODUCT,
+	REFRIGERATION,
+	SCSICONTROLLER,
+	SERIALPORT,
+	SOUND,
+	SYSTEMENCLOSURE,
+	USBCONTROLLER,
+	VIDEOADAPTER
+};
+} //end namespace
