@@ -115,6 +115,8 @@ namespace FileTransferClient
             {
                 _tcpClient.Connect(_strRemoteIP, _iRemotePort);
                 if (_statusDelegate != null) _statusDelegate("Successfully connected to server\r\n");
+                // Only a client given a folder to receive into listens; a sending client's stream is closed by SendFile.
+                if (_RecvFolder == null) return;
                 _thrRecv = new Thread(Recv);
                 _thrRecv.IsBackground = true;
                 _thrRecv.Start();
@@ -175,7 +177,7 @@ namespace FileTransferClient
             try
             {
                 fileTransfer.RecvFile(this._RecvFolder);
-                if (_statusDelegate != null) _statusDelegate(_strFileName + "\r\nrecv complete\r\n");
+                if (_statusDelegate != null) _statusDelegate(fileTransfer.FileName + "\r\nrecv complete\r\n");
             }
             catch(System.IO.IOException)
             {

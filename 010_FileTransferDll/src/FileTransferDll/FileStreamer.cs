@@ -33,6 +33,10 @@ namespace FileTransferDll
             set { _fileProcessedDelegate += value; }
         }
 
+        public string FileName {
+            get { return _strFileName; }
+        }
+
         public NetworkStream TheNetworkStream {
             get { return _networkStream; }
             set { _networkStream = value; }

@@ -162,14 +162,17 @@ namespace FileTransferServer
                 else if (_eDirection == FileDirection.RECV)
                 {
                     fs.RecvFile(strRecvFolder);
-                    if (_statusDelegate != null) _statusDelegate(_strFileName + "\r\nrecv complete\r\n");
+                    if (_statusDelegate != null) _statusDelegate(fs.FileName + "\r\nrecv complete\r\n");
                 }
-                _iNumClientsDone++;
             }
             catch (Exception ex)
             {
                 if (_statusDelegate != null) _statusDelegate(ex.Message + "\r\n");
                 if (_ExceptionHandlerDelegate != null) _ExceptionHandlerDelegate(ex);
+            }
+            finally
+            {
+                _iNumClientsDone++;
             }
         }
 
