@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.Globalization;
 
 namespace LogViewerDll
 {
@@ -147,9 +148,12 @@ namespace LogViewerDll
         /// <returns>List of matching entries</returns>
         public List<Entry_SearchResult> SearchEntries(String strWhat, Enums.SearchOption eWhere, String strStartDate, String strEndDate, String strStartTime, String strEndTime, Enums.SearchType searchType)
         {
-            // The date and time parameters are passed down to each search but none of the searches
-            // reads them. Results therefore cover the whole file whatever range is given.
+            // A file dated outside the date range (dd-mm-yyyy) gives nothing; of the rest, results whose
+            // entry time (for sessions, logon time; hh-mm-ss) is outside the time range are dropped below.
             List<Entry_SearchResult> listSearchResult = new List<Entry_SearchResult>();
+            DateTime dtDate = ParseDate(_date);
+            if (dtDate < ParseDate(strStartDate) || dtDate > ParseDate(strEndDate))
+                return listSearchResult;
 
             #region Decide which type of info we're searching
             // Only one search runs per call. Combined flag values such as APPLICATIONS | URLS, and
@@ -181,7 +185,15 @@ namespace LogViewerDll
             }
             #endregion
 
+            listSearchResult.RemoveAll(r => String.CompareOrdinal(r.EntryTime ?? r.LogonTime, strStartTime) < 0 ||
+                String.CompareOrdinal(r.EntryTime ?? r.LogonTime, strEndTime) > 0);
             return listSearchResult;
+        }
+
+        /// <param name="strDate">Format: dd-mm-yyyy.</param>
+        internal static DateTime ParseDate(String strDate)
+        {
+            return DateTime.ParseExact(strDate, "dd-MM-yyyy", CultureInfo.InvariantCulture);
         }
 
         #region Private - Search Functions
@@ -489,7 +501,8 @@ namespace LogViewerDll
             // Groups the entries by the pair of PCName and LogonTime. Count records how many times
             // each pair repeats, but that count is not copied into the results. The inner scan
             // makes this quadratic in the number of entries.
-            foreach (Entry_LogontimeComputerAndEntryTime item in _listLogonAndComputerEntry)
+            // Where no session list was filled in, the sessions come from the file's entries.
+            foreach (Entry item in (IEnumerable<Entry>)_listLogonAndComputerEntry ?? GetAllEntries())
             {
                 bool bAdd = true;
                 foreach (Entry_LogontimeComputerAndEntryTime look in uniquesFound)

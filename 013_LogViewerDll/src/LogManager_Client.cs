@@ -515,9 +515,9 @@ namespace LogViewerDll
 
             foreach (LogFile logFile in _logFileList)
             {
-                DateTime dtStartDate = DateTime.Parse(strStartDate);
-                DateTime dtEndDate = DateTime.Parse(strEndDate);
-                DateTime dtLogFile = DateTime.Parse(logFile.Date);
+                DateTime dtStartDate = LogFile.ParseDate(strStartDate);
+                DateTime dtEndDate = LogFile.ParseDate(strEndDate);
+                DateTime dtLogFile = LogFile.ParseDate(logFile.Date);
 
                 int iResult1 = dtLogFile.CompareTo(dtStartDate); // LEFT, RESULT, RIGHT.
                 // DateTime.CompareTo returns -1, 0 or 1, so != -1 means on or after the start
@@ -885,7 +885,7 @@ namespace LogViewerDll
                     }
 
                     // After a lookup, this returns the cached LongName, not the raw reply.
-                    strReturn = logFile.LongName;
+                    strReturn = logFile.LongName ?? "";
                     break;
                 }
             }
@@ -900,7 +900,7 @@ namespace LogViewerDll
 
             foreach (LogFile logFile in _logFileList)
             {
-                if (logFile.Date == strDate)
+                if (logFile.Date == strDate && logFile.LongName == strUser)
                 {
                     strReturn = logFile.ShortName;
                     break;
