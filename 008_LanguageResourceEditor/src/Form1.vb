@@ -69,7 +69,7 @@ Public Class Form1
         Grid.Columns.Add("Spanish", "Spanish")
         Grid.Columns.Add("German", "German")
         Grid.Columns.Add("Portuguese", "Portuguese")
-        Grid.Columns.Add("Italian", "Italian")
+        Grid.Columns.Add("Chinese", "Chinese")
 
         '''' Phrases must not be editable, and blank cells
         Grid.Columns(0).ReadOnly = True
@@ -100,6 +100,7 @@ Public Class Form1
         For Each line In lines
             If String.IsNullOrEmpty(line) Then Continue For
             Dim split() As String = line.Split(vbTab)
+            English = "" : EnglishExample = "" : French = "" : Spanish = "" : German = "" : Italian = "" : Portuguese = ""
             For x = 0 To split.Length - 1
                 Select Case x
                     Case 0 : English = split(0)
@@ -133,7 +134,7 @@ Public Class Form1
         ' order, and the save writes rows in this sorted order.
         Grid.Sort(Grid.Columns(1), System.ComponentModel.ListSortDirection.Ascending)
         ResizeGridColumns()
-        Label1.Text = "Current Language Phrases (Total = " & Grid.Rows.Count & ", Words=" & wordCount & ")"
+        Label1.Text = "Current Language Phrases (Total = " & addedPhrases.Count & ", Words=" & wordCount & ")"
     End Sub
 
     Private Sub ResizeGridColumns()
@@ -201,9 +202,9 @@ Public Class Form1
             newRowsFormat.Add(newRowFormat)
         Next
 
-        ' Overwrites the whole resource file with the grid contents.
-        IO.File.WriteAllLines(Application.StartupPath & "\LanguageResources.txt", newRows.ToArray())
-        IO.File.WriteAllLines(Application.StartupPath & "\LanguageResourcesDebug.txt", newRowsFormat.ToArray())
+        ' Overwrites the whole resource file with the grid contents, in the CRLF lines clsLanguageResources splits on.
+        IO.File.WriteAllText(Application.StartupPath & "\LanguageResources.txt", String.Join(vbCrLf, newRows) & vbCrLf)
+        IO.File.WriteAllText(Application.StartupPath & "\LanguageResourcesDebug.txt", String.Join(vbCrLf, newRowsFormat) & vbCrLf)
         madeChanges = False
     End Sub
 
@@ -279,7 +280,7 @@ Public Class Form1
             End If
         Next
         Grid.Rows.Add(New Object() {TextBox1.Text, "", "", "", "", "", ""})
-
+        madeChanges = True
 
     End Sub
 
@@ -300,14 +301,13 @@ Public Class Form1
                     If lines(lineNo).Length = 0 Then Continue For
                     dupFound = False
                     For rowNo As Integer = 0 To Grid.Rows.Count - 1
-                        ' A list line is added only when no row's English Example cell equals it
-                        ' exactly.
-                        If CStr(Grid.Rows(rowNo).Cells(1).Value) = lines(lineNo) Then
+                        ' A list line is added only when no row's English cell equals it exactly.
+                        If CStr(Grid.Rows(rowNo).Cells(0).Value) = lines(lineNo) Then
                             dupFound = True
                             Exit For
                         End If
                     Next
-                    If Not dupFound Then Grid.Rows.Add(New Object() {lines(lineNo), "", "", "", "", "", ""})
+                    If Not dupFound Then Grid.Rows.Add(New Object() {lines(lineNo), "", "", "", "", "", ""}) : madeChanges = True
                 Next
             Catch ex As Exception
             End Try
