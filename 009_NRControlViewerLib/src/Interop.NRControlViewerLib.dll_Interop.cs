@@ -199,5 +199,41 @@ namespace NRControlViewerLib
         bool StartRecording([In, MarshalAs(UnmanagedType.BStr)] string bstrFileName);
         [MethodImpl(MethodImplOptions.InternalCall), DispId(0x1b)]
         void StopRecording();
+        [DispId(2)]
+        bool Connected { [MethodImpl(MethodImplOptions.InternalCall)] get; }
+        [DispId(4)]
+        bool Stretch { [MethodImpl(MethodImplOptions.InternalCall)] get; [MethodImpl(MethodImplOptions.InternalCall)] set; }
+        [DispId(5)]
+        int RemoteScreenWidth { [MethodImpl(MethodImplOptions.InternalCall)] get; }
+        [DispId(6)]
+        int RemoteScreenHeight { [MethodImpl(MethodImplOptions.InternalCall)] get; }
+        [DispId(8)]
+        bool Operable { [MethodImpl(MethodImplOptions.InternalCall)] get; [MethodImpl(MethodImplOptions.InternalCall)] set; }
+        [DispId(10)]
+        IFileQueue FileQueue { [MethodImpl(MethodImplOptions.InternalCall)] [return: MarshalAs(UnmanagedType.Interface)] get; }
+        [DispId(14)]
+        bool InListeningMode { [MethodImpl(MethodImplOptions.InternalCall)] get; }
+        [DispId(15)]
+        enumSTYLE Style { [MethodImpl(MethodImplOptions.InternalCall)] get; [MethodImpl(MethodImplOptions.InternalCall)] set; }
+        [DispId(16)]
+        bool SupportDropFiles { [MethodImpl(MethodImplOptions.InternalCall)] get; [MethodImpl(MethodImplOptions.InternalCall)] set; }
+        [DispId(18)]
+        string LoginUserName { [MethodImpl(MethodImplOptions.InternalCall)] [return: MarshalAs(UnmanagedType.BStr)] get; [MethodImpl(MethodImplOptions.InternalCall)] [param: MarshalAs(UnmanagedType.BStr)] set; }
+        [DispId(19)]
+        string LoginPassword { [MethodImpl(MethodImplOptions.InternalCall)] [return: MarshalAs(UnmanagedType.BStr)] get; [MethodImpl(MethodImplOptions.InternalCall)] [param: MarshalAs(UnmanagedType.BStr)] set; }
+        [DispId(20)]
+        string License { [MethodImpl(MethodImplOptions.InternalCall)] [param: MarshalAs(UnmanagedType.BStr)] set; }
+        [DispId(21)]
+        bool RefreshRegionNotify { [MethodImpl(MethodImplOptions.InternalCall)] get; [MethodImpl(MethodImplOptions.InternalCall)] set; }
+        [DispId(23)]
+        int Frames { [MethodImpl(MethodImplOptions.InternalCall)] get; [MethodImpl(MethodImplOptions.InternalCall)] set; }
+        [DispId(24)]
+        int ReceivedBytes { [MethodImpl(MethodImplOptions.InternalCall)] get; [MethodImpl(MethodImplOptions.InternalCall)] set; }
+        [DispId(28)]
+        bool InRecordingMode { [MethodImpl(MethodImplOptions.InternalCall)] get; }
+        [DispId(29)]
+        bool Tracked { [MethodImpl(MethodImplOptions.InternalCall)] get; [MethodImpl(MethodImplOptions.InternalCall)] set; }
+        [DispId(30)]
+        bool NeverShowScrollBar { [MethodImpl(MethodImplOptions.InternalCall)] get; [MethodImpl(MethodImplOptions.InternalCall)] set; }
     }
 }

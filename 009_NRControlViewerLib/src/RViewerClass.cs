@@ -60,5 +60,52 @@ namespace NRControlViewerLib
         public virtual extern void Add([In, MarshalAs(UnmanagedType.BStr)] string bstrFrom, [In, MarshalAs(UnmanagedType.BStr)] string bstrTo, [In, ComAliasName("NRControlViewerLib.enumDIRECTION")] enumDIRECTION enumDIRECTION, [In] bool bDeleteExisting);
         [MethodImpl(MethodImplOptions.InternalCall)]
         public virtual extern void DeleteAll();
+        [DispId(2)]
+        public virtual extern bool Connected { [MethodImpl(MethodImplOptions.InternalCall)] get; }
+        [DispId(4)]
+        public virtual extern bool Stretch { [MethodImpl(MethodImplOptions.InternalCall)] get; [MethodImpl(MethodImplOptions.InternalCall)] set; }
+        [DispId(5)]
+        public virtual extern int RemoteScreenWidth { [MethodImpl(MethodImplOptions.InternalCall)] get; }
+        [DispId(6)]
+        public virtual extern int RemoteScreenHeight { [MethodImpl(MethodImplOptions.InternalCall)] get; }
+        [DispId(8)]
+        public virtual extern bool Operable { [MethodImpl(MethodImplOptions.InternalCall)] get; [MethodImpl(MethodImplOptions.InternalCall)] set; }
+        [DispId(10)]
+        public virtual extern IFileQueue FileQueue { [MethodImpl(MethodImplOptions.InternalCall)] [return: MarshalAs(UnmanagedType.Interface)] get; }
+        [DispId(14)]
+        public virtual extern bool InListeningMode { [MethodImpl(MethodImplOptions.InternalCall)] get; }
+        [DispId(15)]
+        public virtual extern enumSTYLE Style { [MethodImpl(MethodImplOptions.InternalCall)] get; [MethodImpl(MethodImplOptions.InternalCall)] set; }
+        [DispId(16)]
+        public virtual extern bool SupportDropFiles { [MethodImpl(MethodImplOptions.InternalCall)] get; [MethodImpl(MethodImplOptions.InternalCall)] set; }
+        [DispId(18)]
+        public virtual extern string LoginUserName { [MethodImpl(MethodImplOptions.InternalCall)] [return: MarshalAs(UnmanagedType.BStr)] get; [MethodImpl(MethodImplOptions.InternalCall)] [param: MarshalAs(UnmanagedType.BStr)] set; }
+        [DispId(19)]
+        public virtual extern string LoginPassword { [MethodImpl(MethodImplOptions.InternalCall)] [return: MarshalAs(UnmanagedType.BStr)] get; [MethodImpl(MethodImplOptions.InternalCall)] [param: MarshalAs(UnmanagedType.BStr)] set; }
+        [DispId(20)]
+        public virtual extern string License { [MethodImpl(MethodImplOptions.InternalCall)] [param: MarshalAs(UnmanagedType.BStr)] set; }
+        [DispId(21)]
+        public virtual extern bool RefreshRegionNotify { [MethodImpl(MethodImplOptions.InternalCall)] get; [MethodImpl(MethodImplOptions.InternalCall)] set; }
+        [DispId(23)]
+        public virtual extern int Frames { [MethodImpl(MethodImplOptions.InternalCall)] get; [MethodImpl(MethodImplOptions.InternalCall)] set; }
+        [DispId(24)]
+        public virtual extern int ReceivedBytes { [MethodImpl(MethodImplOptions.InternalCall)] get; [MethodImpl(MethodImplOptions.InternalCall)] set; }
+        [DispId(28)]
+        public virtual extern bool InRecordingMode { [MethodImpl(MethodImplOptions.InternalCall)] get; }
+        [DispId(29)]
+        public virtual extern bool Tracked { [MethodImpl(MethodImplOptions.InternalCall)] get; [MethodImpl(MethodImplOptions.InternalCall)] set; }
+        [DispId(30)]
+        public virtual extern bool NeverShowScrollBar { [MethodImpl(MethodImplOptions.InternalCall)] get; [MethodImpl(MethodImplOptions.InternalCall)] set; }
+        public virtual extern event _IRViewerEvents_OnConnectedEventHandler OnConnected;
+        public virtual extern event _IRViewerEvents_OnResolutionChangeEventHandler OnResolutionChange;
+        public virtual extern event _IRViewerEvents_OnReceiveDataEventHandler OnReceiveData;
+        public virtual extern event _IRViewerEvents_OnBreakEventHandler OnBreak;
+        public virtual extern event _IRViewerEvents_OnRefreshRegionEventHandler OnRefreshRegion;
+        public virtual extern event _IRViewerEvents_OnTransferFileEventHandler OnTransferFile;
+        public virtual extern event _IRViewerEvents_OnTransferFileFailedEventHandler OnTransferFileFailed;
+        public virtual extern event _IRViewerEvents_OnQueryHostFailedEventHandler OnQueryHostFailed;
+        public virtual extern event _IRViewerEvents_OnConnectViaServerFailedEventHandler OnConnectViaServerFailed;
+        public virtual extern event _IRViewerEvents_OnPassthroughRouteFailedEventHandler OnPassthroughRouteFailed;
+        public virtual extern event _IRViewerEvents_OnReceiveRawDataEventHandler OnReceiveRawData;
     }
 }
