@@ -434,86 +434,6 @@ Partial Public Class clsApplicationData
 
 
 
-                ''' <summary>
-                ''' XmlSerializer skips every field marked XmlIgnore, so none of these are saved
-                ''' with this class. After deserialising they hold their type defaults, for example
-                ''' False for Boolean, until set again.
-                ''' </summary>
-                <System.Xml.Serialization.XmlIgnore()> Public ViewThumbnails As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public ViewRoomLayout As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanLockGroup As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanLockInternet As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanDisablePrinting As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanMuteSound As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanDisableUSB As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanLockUser As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanBroadcast As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanScreenshot As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanRecordScreen As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanSendMessage As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanCreateForum As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanUseExam As ExamType
-                <System.Xml.Serialization.XmlIgnore()> Public CanQuickQuestion As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanSendFiles As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanRunAsOnSendFile As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanCollectFiles As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanRunWebandFile As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanRunAsOnRunWebandFile As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanAssignTask As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanLogOniOS As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanLogOffiOS As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanPowerOn As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanPowerOff As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanRestart As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanLogOn As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanLogOff As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanStandby As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanHibernate As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanLockStation As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanUnlockStation As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanUseBlockList As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanUseAllowList As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanUseKeywordList As Boolean
-
-                <System.Xml.Serialization.XmlIgnore()> Public CanUseAdvancedPolicies As AdvancedPolicyAccess
-                <System.Xml.Serialization.XmlIgnore()> Public CanUseLogViewer As AdvancedPolicyAccess
-                <System.Xml.Serialization.XmlIgnore()> Public CanDisableADAccounts As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanEnableAdAccounts As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanChangePasswords As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanAccessRemoteTaskManager As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanUseRemoteCommandPrompt As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanRemoteFileSearch As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanRemoteMimicScript As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanAccessInventoryViewer As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public EventViewer As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public EventAllowedToClear As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanAdminYouID As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanDeployMsi As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanAdminSoftwareLicencing As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanAccessResourceGraphs As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanAdminPowerManagement As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanAdminUsbTracking As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanAdminPrintManagement As PrintAccess
-                <System.Xml.Serialization.XmlIgnore()> Public ShowViolationsInConsole As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public ShowViolationAlerts As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public AdminRequestAssistance As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public ShowRequestAssistanceAlerts As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public ShowAlertsInConsole As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public ShowGeneralWorkstationAlerts As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public AllowedToAccessPersonalGroup As PersonalGroupAccessType
-
-                <System.Xml.Serialization.XmlIgnore()> Public CanViewWorkstations As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public CanViewConsoles As Boolean
-
-
-                <System.Xml.Serialization.XmlIgnore()> Public AllowedToControl As Boolean
-
-
-                <System.Xml.Serialization.XmlIgnore()> Public CanTalkAndListen As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public BypassRemoteControlSecurity As Boolean
-                <System.Xml.Serialization.XmlIgnore()> Public ConfirmOnRemoteView As Boolean
-
-                <System.Xml.Serialization.XmlIgnore()> Public FavouritesAccessLevel As FavouritesData.Favourite_Access_Level
 
 
 
@@ -554,7 +474,7 @@ Partial Public Class clsApplicationData
                 ''' Marked XmlIgnore, so this permission is not written to XML through this
                 ''' property.
                 ''' </summary>
-                <Xml.Serialization.XmlIgnore()> Public Property AllowedToAddGroups() As Boolean
+                <System.Xml.Serialization.XmlIgnore()> Public Property AllowedToAddGroups() As Boolean
                     Get
                         ' Full access overrides the stored flag. With mFullAccess True the getter
                         ' returns True even after the setter stores False, and the stored value
@@ -568,7 +488,7 @@ Partial Public Class clsApplicationData
                     End Set
                 End Property
 
-                <Xml.Serialization.XmlIgnore()> Public Property AllowedToAddPolicies() As Boolean
+                <System.Xml.Serialization.XmlIgnore()> Public Property AllowedToAddPolicies() As Boolean
                     Get
                         ' Same rule as AllowedToAddGroups: full access always allows adding
                         ' policies, whatever was stored.

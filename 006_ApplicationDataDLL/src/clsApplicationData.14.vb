@@ -31,97 +31,97 @@ Partial Public Class clsApplicationData
                 ''' Every right defaults to allowed. A new instance built without the all-denied
                 ''' option therefore grants everything, then loses only what the licence lacks.
                 ''' </summary>
-                Public Property ViewThumbnails() As Boolean = True 'license
-                Public Property ViewRoomLayout() As Boolean = True 'license
+                <System.Xml.Serialization.XmlIgnore()> Public Property ViewThumbnails() As Boolean = True 'license
+                <System.Xml.Serialization.XmlIgnore()> Public Property ViewRoomLayout() As Boolean = True 'license
 
-                Public Property CanLockGroup() As Boolean = True
-                Public Property CanLockInternet() As Boolean = True
-                Public Property CanDisablePrinting() As Boolean = True
-                Public Property CanMuteSound() As Boolean = True
-                Public Property CanDisableUSB() As Boolean = True
-                Public Property CanLockUser() As Boolean = True
-                Public Property CanBroadcast() As Boolean = True
-                Public Property CanScreenshot() As Boolean = True
-                Public Property CanRecordScreen() As Boolean = True
-                Public Property CanSendMessage() As Boolean = True
-                Public Property CanCreateForum() As Boolean = True
-                Public Property CanUseExam() As ExamType = ExamType.NewExam
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanLockGroup() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanLockInternet() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanDisablePrinting() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanMuteSound() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanDisableUSB() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanLockUser() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanBroadcast() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanScreenshot() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanRecordScreen() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanSendMessage() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanCreateForum() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanUseExam() As ExamType = ExamType.NewExam
 
-                Public Property CanQuickQuestion() As Boolean = True
-                Public Property CanSendFiles() As Boolean = True
-                Public Property CanRunAsOnSendFile() As Boolean = True
-                Public Property CanCollectFiles() As Boolean = True
-                Public Property CanRunWebandFile() As Boolean = True
-                Public Property CanRunAsOnRunWebandFile() As Boolean = True
-                Public Property CanAssignTask() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanQuickQuestion() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanSendFiles() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanRunAsOnSendFile() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanCollectFiles() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanRunWebandFile() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanRunAsOnRunWebandFile() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanAssignTask() As Boolean = True
 
-                Public Property CanLogOniOS() As Boolean = True
-                Public Property CanLogOffiOS() As Boolean = True
-
-
-                Public Property CanPowerOn() As Boolean = True
-                Public Property CanPowerOff() As Boolean = True
-                Public Property CanRestart() As Boolean = True
-                Public Property CanLogOn() As Boolean = True
-                Public Property CanLogOff() As Boolean = True
-                Public Property CanStandby() As Boolean = True
-                Public Property CanHibernate() As Boolean = True
-                Public Property CanLockStation() As Boolean = True
-                Public Property CanUnlockStation() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanLogOniOS() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanLogOffiOS() As Boolean = True
 
 
-                Public Property CanUseBlockList() As Boolean = True
-                Public Property CanUseAllowList() As Boolean = True
-                Public Property CanUseKeywordList() As Boolean = True
-                Public Property CanUseAdvancedPolicies() As AdvancedPolicyAccess = AdvancedPolicyAccess.AccessAll
-                Public Property CanUseLogViewer() As AdvancedPolicyAccess = AdvancedPolicyAccess.AccessAll
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanPowerOn() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanPowerOff() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanRestart() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanLogOn() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanLogOff() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanStandby() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanHibernate() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanLockStation() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanUnlockStation() As Boolean = True
 
-                Public Property CanDisableADAccounts() As Boolean = True
-                Public Property CanEnableAdAccounts() As Boolean = True
-                Public Property CanChangePasswords() As Boolean = True
 
-                Public Property CanAccessRemoteTaskManager() As Boolean = True
-                Public Property CanUseRemoteCommandPrompt() As Boolean = True
-                Public Property CanRemoteFileSearch() As Boolean = True
-                Public Property CanRemoteMimicScript() As Boolean = True
-                Public Property CanAccessInventoryViewer() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanUseBlockList() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanUseAllowList() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanUseKeywordList() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanUseAdvancedPolicies() As AdvancedPolicyAccess = AdvancedPolicyAccess.AccessAll
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanUseLogViewer() As AdvancedPolicyAccess = AdvancedPolicyAccess.AccessAll
 
-                Public Property EventViewer() As Boolean = True
-                Public Property EventAllowedToClear() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanDisableADAccounts() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanEnableAdAccounts() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanChangePasswords() As Boolean = True
 
-                Public Property CanAdminYouID() As Boolean = True
-                Public Property CanDeployMsi() As Boolean = True
-                Public Property CanAdminSoftwareLicencing() As Boolean = True
-                Public Property CanAccessResourceGraphs() As Boolean = True
-                Public Property CanAdminPowerManagement() As Boolean = True
-                Public Property CanAdminUsbTracking() As Boolean = True
-                Public Property CanAdminPrintManagement() As PrintAccess = PrintAccess.FullAccess
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanAccessRemoteTaskManager() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanUseRemoteCommandPrompt() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanRemoteFileSearch() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanRemoteMimicScript() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanAccessInventoryViewer() As Boolean = True
 
-                Public Property ShowViolationsInConsole() As Boolean = True
-                Public Property ShowViolationAlerts() As Boolean = True
-                Public Property AdminRequestAssistance() As Boolean = True
-                Public Property ShowRequestAssistanceAlerts() As Boolean = True
-                Public Property ShowAlertsInConsole() As Boolean = True
-                Public Property ShowGeneralWorkstationAlerts() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property EventViewer() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property EventAllowedToClear() As Boolean = True
 
-                Public Property AllowedToAccessPersonalGroup() As PersonalGroupAccessType = PersonalGroupAccessType.AccessAll
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanAdminYouID() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanDeployMsi() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanAdminSoftwareLicencing() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanAccessResourceGraphs() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanAdminPowerManagement() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanAdminUsbTracking() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanAdminPrintManagement() As PrintAccess = PrintAccess.FullAccess
+
+                <System.Xml.Serialization.XmlIgnore()> Public Property ShowViolationsInConsole() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property ShowViolationAlerts() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property AdminRequestAssistance() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property ShowRequestAssistanceAlerts() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property ShowAlertsInConsole() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property ShowGeneralWorkstationAlerts() As Boolean = True
+
+                <System.Xml.Serialization.XmlIgnore()> Public Property AllowedToAccessPersonalGroup() As PersonalGroupAccessType = PersonalGroupAccessType.AccessAll
 #End Region
 
 #Region "View Workstations"
-                Public Property CanViewWorkstations() As Boolean = True
-                Public Property CanViewConsoles() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanViewWorkstations() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanViewConsoles() As Boolean = True
 
-                Public Property AllowedToControl() As Boolean = True
-                Public Property CanTalkAndListen() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property AllowedToControl() As Boolean = True
+                <System.Xml.Serialization.XmlIgnore()> Public Property CanTalkAndListen() As Boolean = True
                 ''' <summary>
                 ''' These two default to False even when full rights are granted. The all-denied
                 ''' path sets them to False as well.
                 ''' </summary>
-                Public Property BypassRemoteControlSecurity() As Boolean = False
-                Public Property ConfirmOnRemoteView() As Boolean = False
+                <System.Xml.Serialization.XmlIgnore()> Public Property BypassRemoteControlSecurity() As Boolean = False
+                <System.Xml.Serialization.XmlIgnore()> Public Property ConfirmOnRemoteView() As Boolean = False
 
 
-                Public Property FavouritesAccessLevel() As FavouritesData.Favourite_Access_Level = FavouritesData.Favourite_Access_Level.Full_Access
+                <System.Xml.Serialization.XmlIgnore()> Public Property FavouritesAccessLevel() As FavouritesData.Favourite_Access_Level = FavouritesData.Favourite_Access_Level.Full_Access
 #End Region
 
                 Private m_MadeChangesToThisEntity As Boolean = False

@@ -463,7 +463,7 @@ Partial Public Class clsApplicationData
             ''' <param name="pPolicySchedules">Schedule for when the policy can run</param>
             ''' <returns>True if success</returns>
             ''' <remarks></remarks>
-            Public Function AddGroupPolicy(ByVal pPolicyName As String, ByVal pPolicyState As PolicyState, ByVal pPolicySchedules As List(Of clsGroupPolicy.clsGroupPolicySchedule)) As Boolean
+            Public Function AddGroupPolicy(ByVal pPolicyName As String, ByVal pPolicyState As PolicyState, Optional ByVal pPolicySchedules As List(Of clsGroupPolicy.clsGroupPolicySchedule) = Nothing) As Boolean
                 Try
                     Dim xPolicy As New clsGroupPolicy
                     'add reference to application data

@@ -80,8 +80,6 @@ Partial Public Class clsApplicationData
                 End Sub
 
 
-                Private m_CompareType As CompareType = CompareType.CompareNone
-                Private m_ItemNameToCompare As String = ""
 
                 ''' <summary>
                 ''' One entry of a block-list item's action list. ActionType starts as Not_Set

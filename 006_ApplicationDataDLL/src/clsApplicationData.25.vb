@@ -1,6 +1,5 @@
 Option Compare Text
 Option Explicit On
-Imports DevComponents.DotNetBar
 Imports Newtonsoft.Json
 Imports System.Management
 Imports Microsoft.Win32
@@ -23,7 +22,7 @@ Partial Public Class clsApplicationData
                 'NOTE: THE CODE IN THIS ROUTINE MUST MATCH THE CODE IN ANDROIDS ApplyAppliedActions
                 '------------------------
                 Dim FoundAPolicyWithThisAction_ThatHasNotBeenOverriddenByAnotherPolicy As Boolean = False
-                Dim CurrentTime As Integer = TaltetraTimeNow
+                Dim CurrentTime As Integer = m_ReferenceToApplicationData.WakeOnLanTimes.TaltetraTimeNow
 
                 Dim l_SecondsTilEnd As Integer = 0
                 Dim i As Integer
@@ -428,7 +427,7 @@ Partial Public Class clsApplicationData
 
                 'NOTE: THE CODE IN THIS ROUTINE MUST MATCH THE CODE IN ANDROIDS ApplyAppliedActions
                 '------------------------
-                Dim CurrentTime As Integer = TaltetraTimeNow
+                Dim CurrentTime As Integer = m_ReferenceToApplicationData.WakeOnLanTimes.TaltetraTimeNow
 
                 Dim l_SecondsTilEnd As Integer = 0
                 Dim l_SplitChar As Char = Chr(167)
@@ -622,7 +621,7 @@ Partial Public Class clsApplicationData
                                 m_GroupSettings.ShowFloatForm = True
                             Case GroupSettingType.UseV2Proxy
                                 m_GroupSettings.UseV2Proxy = True
-                            Case GroupSettingType.UseYouIDSSI
+                            Case GroupSettingType.UseYouSYTELIO
                                 m_GroupSettings.UseYouIDSSI = True
                             Case GroupSettingType.ShowAUP
                                 m_GroupSettings.ShowAUP = t.GroupSettingParameters

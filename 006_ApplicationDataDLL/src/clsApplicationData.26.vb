@@ -6,7 +6,6 @@ Imports Microsoft.Win32
 Imports System.Security.Cryptography
 Imports System.IO
 Imports System.Management
-Imports DevComponents.DotNetBar
 
 
 Partial Public Class clsApplicationData

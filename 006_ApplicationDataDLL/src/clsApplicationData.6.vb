@@ -1,7 +1,6 @@
 Option Compare Text
 Imports System.IO
 Imports System.Timers
-Imports DevComponents.DotNetBar
 Imports System.Net.Mail
 Imports ApplicationDataDLL.clsApplicationData.clsTaltetraSettings.clsConsoleAccessRights.clsAccessRight
 Partial Public Class clsApplicationData
@@ -13,7 +12,7 @@ Partial Public Class clsApplicationData
     Partial Public Class clsTaltetraSettings
         Private m_SettingsCacheAsString As String = ""
         Private m_SettingsCacheCompressedAsString As String = ""
-        Private m_LanguageToUse As Language = clsApplicationData.clsTaltetraSettings.Language.NotSet
+        Private m_LanguageToUse As Language = Language.NotSet
         ''' <summary>
         ''' Kept as a string and starts empty until something assigns it.
         ''' </summary>

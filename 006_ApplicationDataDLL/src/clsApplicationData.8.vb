@@ -4,7 +4,6 @@ Imports Microsoft.Win32
 Imports System.Security
 Imports System.Security.Cryptography
 Imports Newtonsoft.Json
-Imports TaltetraServerDLL
 
 Partial Public Class clsApplicationData
 

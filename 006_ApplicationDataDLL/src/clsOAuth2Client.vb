@@ -132,3 +132,38 @@ Public Class clsOAuth2Client
     End Function
 
 End Class
+
+''' <summary>
+''' The token server's reply to RequestClientCredentials: the JSON body of a success, or the
+''' HTTP status and body of a failure.
+''' </summary>
+Public Class TokenResponse
+    Public ReadOnly Property Raw As String
+    Public ReadOnly Property HttpErrorStatusCode As HttpStatusCode
+    Public ReadOnly Property IsError As Boolean
+    Public ReadOnly Property AccessToken As String
+    Public ReadOnly Property TokenType As String
+    Public ReadOnly Property ExpiresIn As Integer
+    Public ReadOnly Property [Error] As String
+
+    Public Sub New(raw As String)
+        Me.Raw = raw
+        Try
+            Dim json = Newtonsoft.Json.Linq.JObject.Parse(raw)
+            AccessToken = CStr(json("access_token"))
+            TokenType = CStr(json("token_type"))
+            ExpiresIn = If(json("expires_in") Is Nothing, 0, CInt(json("expires_in")))
+            [Error] = CStr(json("error"))
+        Catch ex As Newtonsoft.Json.JsonException
+            [Error] = ex.Message
+        End Try
+        IsError = Not String.IsNullOrEmpty([Error])
+    End Sub
+
+    Public Sub New(statusCode As HttpStatusCode, reason As String)
+        Raw = reason
+        HttpErrorStatusCode = statusCode
+        IsError = True
+        [Error] = reason
+    End Sub
+End Class

@@ -19,25 +19,13 @@ Partial Public Class clsApplicationData
 
         'If the application is the client then make sure that we dont parse to XML the big AUP texts etc
 
-        Private m_PatchIdent As String
 
 
         'timetable veriables
 
-        Private _lockMessageCustomPolicy As String
-        Private _lockMessageCustomNetwork As String
 
-        Private _Sharpcatagories As List(Of clsSharpCategory)
-        Private _Sharpstatus As List(Of String)
-        Private _Sharpseverity As List(Of String)
-        Private _SharpOn As Boolean
-        Private _SharpOnLogonScreen As Boolean
-        Private _SharpOnDesktop As Boolean
-        Private _SharpDefWelText As Boolean
         Private _sharpWelcome As String
-        Private _sharpSchoolLogo As String
 
-        Private _SharpDisableAnonymous As Boolean
 
         Public Property TTEnabled As Boolean
             Get
@@ -132,35 +120,8 @@ Partial Public Class clsApplicationData
             End Get
         End Property
 
-        Public Property lockMessageCustomPolicy As String
-            Get
-                Return _lockMessageCustomPolicy
-            End Get
-            Set(value As String)
-                _lockMessageCustomPolicy = value
-            End Set
-        End Property
-
-        Public Property lockMessageCustomNetwork As String
-            Get
-                Return _lockMessageCustomNetwork
-            End Get
-            Set(value As String)
-                _lockMessageCustomNetwork = value
-            End Set
-        End Property
-
 
         'Sharp Settings
-
-        Public Property Sharpcatagories As List(Of clsSharpCategory)
-            Get
-                Return _Sharpcatagories
-            End Get
-            Set(ByVal value As List(Of clsSharpCategory))
-                _Sharpcatagories = value
-            End Set
-        End Property
 
         Public Property Sharpcontacts As List(Of clsSharpContact)
             Get
@@ -171,84 +132,12 @@ Partial Public Class clsApplicationData
             End Set
         End Property
 
-        Public Property Sharpstatus As List(Of String)
-            Get
-                Return _Sharpstatus
-            End Get
-            Set(ByVal value As List(Of String))
-                _Sharpstatus = value
-            End Set
-        End Property
-
-        Public Property Sharpseverity As List(Of String)
-            Get
-                Return _Sharpseverity
-            End Get
-            Set(ByVal value As List(Of String))
-                _Sharpseverity = value
-            End Set
-        End Property
-
-        Public Property SharpOn As Boolean
-            Get
-                Return _SharpOn
-            End Get
-            Set(ByVal value As Boolean)
-                _SharpOn = value
-            End Set
-        End Property
-
-        Public Property SharpOnLogonScreen As Boolean
-            Get
-                Return _SharpOnLogonScreen
-            End Get
-            Set(ByVal value As Boolean)
-                _SharpOnLogonScreen = value
-            End Set
-        End Property
-
-        Public Property SharpOnDesktop As Boolean
-            Get
-                Return _SharpOnDesktop
-            End Get
-            Set(ByVal value As Boolean)
-                _SharpOnDesktop = value
-            End Set
-        End Property
-
-        Public Property SharpDefWelText As Boolean
-            Get
-                Return _SharpDefWelText
-            End Get
-            Set(ByVal value As Boolean)
-                _SharpDefWelText = value
-            End Set
-        End Property
-
         Public Property sharpWelcome As String
             Get
                 Return _sharpWelcome
             End Get
             Set(ByVal value As String)
                 _sharpWelcome = value
-            End Set
-        End Property
-
-        Public Property sharpSchoolLogo As String
-            Get
-                Return _sharpSchoolLogo
-            End Get
-            Set(ByVal value As String)
-                _sharpSchoolLogo = value
-            End Set
-        End Property
-
-        Public Property SharpDisableAnonymous As Boolean
-            Get
-                Return _SharpDisableAnonymous
-            End Get
-            Set(ByVal value As Boolean)
-                _SharpDisableAnonymous = value
             End Set
         End Property
 

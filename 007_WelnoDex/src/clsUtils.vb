@@ -913,6 +913,14 @@ ByRef pCount As Integer) As Integer
 
     End Function
 
+    ''' <summary>
+    ''' Plain Base64 (no compression) back to its UTF-8 text. Nothing or empty input gives "".
+    ''' </summary>
+    Public Shared Function DecodeFromBase64(ByVal pBase64String As String) As String
+        If pBase64String = "" Then Return ""
+        Return System.Text.Encoding.UTF8.GetString(System.Convert.FromBase64String(pBase64String))
+    End Function
+
 #End Region
 
 #Region "copy directory"

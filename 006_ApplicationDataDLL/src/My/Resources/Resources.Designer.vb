@@ -40,5 +40,14 @@ Namespace My.Resources
                 resourceCulture = value
             End Set
         End Property
+
+        '''<summary>
+        '''  Looks up the phrase list used when no LanguageResources.txt is found.
+        '''</summary>
+        Friend ReadOnly Property LanguageResources() As String
+            Get
+                Return ResourceManager.GetString("LanguageResources", resourceCulture)
+            End Get
+        End Property
     End Module
 End Namespace
