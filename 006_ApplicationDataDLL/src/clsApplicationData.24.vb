@@ -41,6 +41,7 @@ Partial Public Class clsApplicationData
 
                     Try
 
+                        Me.m_ReferenceToApplicationData = pReferenceToApplicationData
                         Me.m_ItemName = pItemName
 
                         Me.m_BlockedCaption = pBlockedCaption

@@ -128,7 +128,7 @@ Partial Public Class clsApplicationData
         '-----------------------------------------------
         'Sharp
         Public Property Sharpcatagories As New List(Of clsSharpCategory)
-        Public Sharpcons As New List(Of clsSharpContact)
+        <System.Xml.Serialization.XmlIgnore()> Public Sharpcons As New List(Of clsSharpContact)
 
         Public Property Sharpstatus As New List(Of String)
         Public Property Sharpseverity As New List(Of String)

@@ -398,11 +398,11 @@ Partial Public Class clsApplicationData
     ''' <summary>
     ''' The names are appended with no separator, so m_ApplicationPath must end with a backslash.
     ''' </summary>
-    Private m_TaltetraSettingsFileName As String = m_ApplicationPath & "data\SettingsV2.xml"
-    Private m_TaltetraSettingsOldFileName As String = m_ApplicationPath & "data\Settings.xml"
-    Private m_TaltetraGroupsFileName As String = m_ApplicationPath & "data\Groups.xml"
-    Private m_TaltetraPoliciesFileName As String = m_ApplicationPath & "data\Policies.xml"
-    Private m_TaltetraLicenceFileName As String = m_ApplicationPath & "data\Licence.xml"
+    Private m_TaltetraSettingsFileName As String = m_ApplicationPath & "Data\SettingsV2.xml"
+    Private m_TaltetraSettingsOldFileName As String = m_ApplicationPath & "Data\Settings.xml"
+    Private m_TaltetraGroupsFileName As String = m_ApplicationPath & "Data\Groups.xml"
+    Private m_TaltetraPoliciesFileName As String = m_ApplicationPath & "Data\Policies.xml"
+    Private m_TaltetraLicenceFileName As String = m_ApplicationPath & "Data\Licence.xml"
 
     Private m_TaltetraSettings As clsTaltetraSettings
 
@@ -615,6 +615,8 @@ Partial Public Class clsApplicationData
         m_InternetExplorer = New clsDownloadThroughHTTP(Me)
         m_AppliedPolicies = New clsAppliedPolicies(Me)
         m_Licence = New clsLicence2()
+        m_TaltetraSettings.SetReferenceToApplicationData(Me)
+        m_Licence.SetReferenceToApplicationData(Me)
         ' WakeOnLanTimes returns Nothing until this line has run.
         m_WakeOnLanTimes = New clsWakeOnLanTimes(Me)
     End Sub

@@ -96,14 +96,14 @@ Public Class clsOAuth2Client
         ' The proxy has to be set before the request stream is opened below.
         If proxyServer IsNot Nothing Then : request.Proxy = proxyServer : End If
 
-        ' Request the token
-        Using requestStream = request.GetRequestStream()
-            ' The form body is fully written and its stream closed before GetResponse is called.
-            Dim encodedBytes = FormUrlEncodedContent.GetContentByteArray(NameValueCollection)
-            requestStream.Write(encodedBytes, 0, encodedBytes.Length)
-        End Using
-
         Try
+            ' Request the token
+            Using requestStream = request.GetRequestStream()
+                ' The form body is fully written and its stream closed before GetResponse is called.
+                Dim encodedBytes = FormUrlEncodedContent.GetContentByteArray(NameValueCollection)
+                requestStream.Write(encodedBytes, 0, encodedBytes.Length)
+            End Using
+
             Dim response = DirectCast(request.GetResponse(), HttpWebResponse)
 
             Dim responseText As String
@@ -117,6 +117,8 @@ Public Class clsOAuth2Client
         Catch ex As WebException
             ' An error status from the server arrives as a WebException, so its status and body
             ' are returned rather than thrown.
+            ' With no answer at all (no connection, no such host) the failure text is returned.
+            If ex.Response Is Nothing Then Return New TokenResponse(CType(0, HttpStatusCode), ex.Message)
             Using response = ex.Response
                 Dim httpResponse = DirectCast(response, HttpWebResponse)
 

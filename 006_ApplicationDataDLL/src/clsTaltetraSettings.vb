@@ -286,20 +286,20 @@ Partial Public Class clsApplicationData
             End Set
         End Property
 
-        Public Property PCreditDefaultColourCost As Integer
+        Public Property PCreditDefaultColourCost As Double
             Get
                 Return m_PCreditDefaultColourCost
             End Get
-            Set(ByVal value As Integer)
+            Set(ByVal value As Double)
                 m_PCreditDefaultColourCost = value
             End Set
         End Property
 
-        Public Property PCreditDefaultMonoCost As Integer
+        Public Property PCreditDefaultMonoCost As Double
             Get
                 Return m_PCreditDefaultMonoCost
             End Get
-            Set(ByVal value As Integer)
+            Set(ByVal value As Double)
                 m_PCreditDefaultMonoCost = value
             End Set
         End Property

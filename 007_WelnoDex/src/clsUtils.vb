@@ -815,16 +815,17 @@ ByRef pCount As Integer) As Integer
             CompressedStream = New MemoryStream(pBytes)
             compress = New GZipStream(CompressedStream, CompressionMode.Decompress)
             Dim i As Integer = -1
-            Dim ReadBytes(0) As Byte
+            Dim ReadBytes(-1) As Byte, Buffer(4095) As Byte
             Do Until i = 0
-                i = compress.Read(pBytes, 0, pBytes.Length)
+                i = compress.Read(Buffer, 0, Buffer.Length)
                 If i > 0 Then
                     ReDim Preserve ReadBytes(UBound(ReadBytes) + i)
-                    Array.ConstrainedCopy(pBytes, 0, ReadBytes, UBound(ReadBytes) - i, i)
+                    Array.ConstrainedCopy(Buffer, 0, ReadBytes, UBound(ReadBytes) - i + 1, i)
                 End If
             Loop
-            Return pBytes
+            Return ReadBytes
         Catch ex As Exception
+            DecompressBytes = pBytes
         Finally
             Try
                 If compress IsNot Nothing Then
@@ -837,7 +838,6 @@ ByRef pCount As Integer) As Integer
                 End If
             Catch ex As Exception
             End Try
-            DecompressBytes = pBytes
         End Try
 
     End Function

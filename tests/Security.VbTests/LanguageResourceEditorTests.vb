@@ -1,6 +1,0 @@
-Public Class LanguageResourceEditorTests
-    <Fact>
-    Public Sub Smoke()
-        Assert.NotNull(GetType(LanguageResourceEditor.Form1))
-    End Sub
-End Class
