@@ -41,6 +41,7 @@ Partial Public Class clsApplicationData
 
                     Try
 
+                        Me.m_ReferenceToApplicationData = pReferenceToApplicationData
                         Me.m_ItemName = pItemName
 
                         Me.m_BlockedCaption = pBlockedCaption
@@ -80,8 +81,6 @@ Partial Public Class clsApplicationData
                 End Sub
 
 
-                Private m_CompareType As CompareType = CompareType.CompareNone
-                Private m_ItemNameToCompare As String = ""
 
                 ''' <summary>
                 ''' One entry of a block-list item's action list. ActionType starts as Not_Set
