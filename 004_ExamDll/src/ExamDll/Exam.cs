@@ -39,8 +39,8 @@ namespace ExamDll
         public string Examinee { get => _strExaminee; set => _strExaminee = value; }
         public int NumQuestions { get => _listQuestions.Count; }
         /// <summary>
-        /// In per-question mode each question is worth one mark; otherwise every possible answer
-        /// counts, correct or not.
+        /// In per-question mode each question is worth one mark; otherwise each correct answer
+        /// is a mark, as in per-mark scoring.
         /// </summary>
         public int NumAvailableMarks
         {
@@ -55,7 +55,7 @@ namespace ExamDll
                     int iCount = 0;
                     foreach (Question q in _listQuestions)
                     {
-                        iCount += q.PossibleAnswers.Count;
+                        iCount += q.TotalMarksForQuestion;
                     }
                     return iCount;
                 }catch(Exception)
@@ -184,6 +184,7 @@ namespace ExamDll
                 Exam exam = (Exam)serializer.Deserialize(xmlReader);
                 _iCurrentNum = exam._iCurrentNum;
                 _iNumCorrect = exam._iNumCorrect;
+                _iNumPassed = exam._iNumPassed;
                 _listQuestions = exam._listQuestions;
                 _strExaminee = exam._strExaminee;
                 _examType = exam._examType;
@@ -271,8 +272,7 @@ namespace ExamDll
         }
 
         /// <summary>
-        /// With bStart the cursor is reset to -1 and then decremented to -2, so the lookup fails
-        /// and null is returned.
+        /// With bStart the cursor goes from Count to Count-1, giving the last question.
         /// </summary>
         public Question GetPrevQuestion(bool bStart)
         {
@@ -280,7 +280,7 @@ namespace ExamDll
             {
                 if (bStart)
                 {
-                    _iCurrentNum = -1;
+                    _iCurrentNum = _listQuestions.Count;
                 }
                 // The cursor is moved before the lookup, so it stays moved even when the lookup
                 // throws and null is returned.
@@ -361,9 +361,8 @@ namespace ExamDll
                     }
 
                 }
-                // An empty list gives 0/0, which is NaN in float arithmetic rather than an
-                // exception.
-                float fPerc = (float)_iNumCorrect / (float)_listQuestions.Count;
+                // An empty list marks 0.
+                float fPerc = _listQuestions.Count == 0 ? 0.0f : (float)_iNumCorrect / (float)_listQuestions.Count;
                 float fResult = fPerc * 100.0f;
                 return fResult;
             }
@@ -401,9 +400,8 @@ namespace ExamDll
                         _iNumCorrect += q.Mark();
                     }
                 }
-                // Float division does not throw when no answer is marked correct; the result is
-                // NaN or infinity, not the catch path.
-                float fPercFraction = (float)_iNumCorrect / (float)iCount;
+                // No answer marked correct marks 0.
+                float fPercFraction = iCount == 0 ? 0.0f : (float)_iNumCorrect / (float)iCount;
                 float fPercentage = fPercFraction * 100.0f;
                 return fPercentage;
             }catch(Exception ex)
