@@ -11,6 +11,8 @@ using ExamDll;
 
 namespace ExamControl;
 
+public delegate void DoneDelegate();
+
 public class ExamTaker : UserControl
 {
 	public class clsLanguageText
@@ -822,12 +824,12 @@ public class ExamTaker : UserControl
 			richTextBox1.Rtf = currentQuestion.TheQuestion;
 			switch (currentQuestion.QuestionType)
 			{
-			case EQuestionType.open:
+			case EQuestionType.TYPE_WRITTEN:
 				tabAnswers.SelectedTabIndex = 0;
 				label_answerDesc.Text = LanguageText.AnswerDescription_WriteYourAnswer_Phrase;
 				textBox_writtenAnswer.Text = currentQuestion.TheWrittenAnswer;
 				break;
-			case EQuestionType.one_of_n:
+			case EQuestionType.TYPE_MULTIPLECHOICE_1:
 				tabAnswers.SelectedTabIndex = 1;
 				label_answerDesc.Text = LanguageText.AnswerDescription_SelectOneAnswer_Phrase;
 				// Visibility follows the count of answers, while text and check state follow the
@@ -912,7 +914,7 @@ public class ExamTaker : UserControl
 					}
 				}
 				break;
-			case EQuestionType.select:
+			case EQuestionType.TYPE_MULTIPLECHOICE_MANY:
 			{
 				tabAnswers.SelectedTabIndex = 2;
 				label_answerDesc.Text = LanguageText.AnswerDescription_SelectMultipleAnswers_Phrase;
@@ -1098,11 +1100,9 @@ public class ExamTaker : UserControl
 		{
 			result = false;
 			Question currentQuestion = _exam.GetCurrentQuestion();
-			// Pass is reset on every save. Nothing here sets it back to true.
-			currentQuestion.Pass = false;
 			switch (currentQuestion.QuestionType)
 			{
-			case EQuestionType.open:
+			case EQuestionType.TYPE_WRITTEN:
 			{
 				// A written answer always counts as answered, even when the box is empty.
 				result = true;
@@ -1121,7 +1121,7 @@ public class ExamTaker : UserControl
 				currentQuestion.TheWrittenAnswer = textBox_writtenAnswer.Text;
 				break;
 			}
-			case EQuestionType.one_of_n:
+			case EQuestionType.TYPE_MULTIPLECHOICE_1:
 			{
 				Answer answer = null;
 				// Clears every stored choice first, so a choice unselected on screen does not stay
@@ -1165,7 +1165,7 @@ public class ExamTaker : UserControl
 				}
 				break;
 			}
-			case EQuestionType.select:
+			case EQuestionType.TYPE_MULTIPLECHOICE_MANY:
 			{
 				foreach (KeyValuePair<char, Answer> item3 in currentQuestion.PossibleAnswers)
 				{
@@ -1228,6 +1228,8 @@ public class ExamTaker : UserControl
 				break;
 			}
 			}
+			// A question saved without an answer (Prev, time up) counts as passed.
+			currentQuestion.Pass = !result;
 		}
 		catch (System.Exception ex)
 		{
@@ -1280,7 +1282,7 @@ public class ExamTaker : UserControl
 		try
 		{
 			Question currentQuestion = _exam.GetCurrentQuestion();
-			if (currentQuestion.QuestionType == EQuestionType.select)
+			if (currentQuestion.QuestionType == EQuestionType.TYPE_MULTIPLECHOICE_MANY)
 			{
 				int num = correctAnswerCount(currentQuestion);
 				int num2 = 0;
@@ -1426,6 +1428,7 @@ public class ExamTaker : UserControl
 				return;
 			}
 			lblTimeRemaining.Text = LanguageText.TimeUp_Phrase;
+			SetAnswer();
 			_exam.ExamComplete = true;
 			examTimer.Stop();
 			if (_timeUpHandler != null)
