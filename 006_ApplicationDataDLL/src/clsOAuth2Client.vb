@@ -96,14 +96,14 @@ Public Class clsOAuth2Client
         ' The proxy has to be set before the request stream is opened below.
         If proxyServer IsNot Nothing Then : request.Proxy = proxyServer : End If
 
-        ' Request the token
-        Using requestStream = request.GetRequestStream()
-            ' The form body is fully written and its stream closed before GetResponse is called.
-            Dim encodedBytes = FormUrlEncodedContent.GetContentByteArray(NameValueCollection)
-            requestStream.Write(encodedBytes, 0, encodedBytes.Length)
-        End Using
-
         Try
+            ' Request the token
+            Using requestStream = request.GetRequestStream()
+                ' The form body is fully written and its stream closed before GetResponse is called.
+                Dim encodedBytes = FormUrlEncodedContent.GetContentByteArray(NameValueCollection)
+                requestStream.Write(encodedBytes, 0, encodedBytes.Length)
+            End Using
+
             Dim response = DirectCast(request.GetResponse(), HttpWebResponse)
 
             Dim responseText As String
@@ -117,6 +117,8 @@ Public Class clsOAuth2Client
         Catch ex As WebException
             ' An error status from the server arrives as a WebException, so its status and body
             ' are returned rather than thrown.
+            ' With no answer at all (no connection, no such host) the failure text is returned.
+            If ex.Response Is Nothing Then Return New TokenResponse(CType(0, HttpStatusCode), ex.Message)
             Using response = ex.Response
                 Dim httpResponse = DirectCast(response, HttpWebResponse)
 
@@ -131,4 +133,39 @@ Public Class clsOAuth2Client
 
     End Function
 
+End Class
+
+''' <summary>
+''' The token server's reply to RequestClientCredentials: the JSON body of a success, or the
+''' HTTP status and body of a failure.
+''' </summary>
+Public Class TokenResponse
+    Public ReadOnly Property Raw As String
+    Public ReadOnly Property HttpErrorStatusCode As HttpStatusCode
+    Public ReadOnly Property IsError As Boolean
+    Public ReadOnly Property AccessToken As String
+    Public ReadOnly Property TokenType As String
+    Public ReadOnly Property ExpiresIn As Integer
+    Public ReadOnly Property [Error] As String
+
+    Public Sub New(raw As String)
+        Me.Raw = raw
+        Try
+            Dim json = Newtonsoft.Json.Linq.JObject.Parse(raw)
+            AccessToken = CStr(json("access_token"))
+            TokenType = CStr(json("token_type"))
+            ExpiresIn = If(json("expires_in") Is Nothing, 0, CInt(json("expires_in")))
+            [Error] = CStr(json("error"))
+        Catch ex As Newtonsoft.Json.JsonException
+            [Error] = ex.Message
+        End Try
+        IsError = Not String.IsNullOrEmpty([Error])
+    End Sub
+
+    Public Sub New(statusCode As HttpStatusCode, reason As String)
+        Raw = reason
+        HttpErrorStatusCode = statusCode
+        IsError = True
+        [Error] = reason
+    End Sub
 End Class
