@@ -70,8 +70,8 @@ Public Class clsUtils
         Dim strReturn As String = ""
         Try
             usr_info_10 = New USER_INFO_10
-            Dim bytMachinename() As Byte = System.Text.Encoding.UTF8.GetBytes(MachineName & vbNullChar)
-            Dim bytAccountName() As Byte = System.Text.Encoding.UTF8.GetBytes(AccountName & vbNullChar)
+            Dim bytMachinename() As Byte = System.Text.Encoding.Unicode.GetBytes(MachineName & vbNullChar)
+            Dim bytAccountName() As Byte = System.Text.Encoding.Unicode.GetBytes(AccountName & vbNullChar)
             lngAPIReturn = NetUserGetInfo(bytMachinename(0), bytAccountName(0), 10, ptrInfo)
             If lngAPIReturn = 0 Then
                 ' PtrToStructure copies the strings into managed memory, so the buffer can be
@@ -111,7 +111,7 @@ Public Class clsUtils
     Private Declare Unicode Function NetUserGetInfo Lib "NETAPI32" (ByRef servername As Byte, _
                ByRef Username As Byte, ByVal level As Integer, ByRef buffer As IntPtr) As Integer
 
-    Private Declare Unicode Function NetApiBufferFree Lib "netapi32.dll" (ByRef buffer As IntPtr) As Long
+    Private Declare Unicode Function NetApiBufferFree Lib "netapi32.dll" (ByVal buffer As IntPtr) As Integer
 #End Region
 
 #Region "IsInteger etc"
@@ -651,11 +651,12 @@ Private Shared Function Process32Next(ByVal hSnapshot As IntPtr, ByRef lppe As P
     End Function
 
     Private Shared Function TSClientSessionID() As Integer
-        ' Starts as the active console session, which is returned when the query fails.
-        Dim _Type As Integer = CInt(WTSGetActiveConsoleSessionId())
+        Dim _Type As Integer = -1
         Dim nodeBuffer As IntPtr = IntPtr.Zero
         Dim nodeBufferSize As Integer
         Try
+            ' Starts as the active console session (-1 when none), which is returned when the query fails.
+            _Type = WTSGetActiveConsoleSessionId()
             If WTSQuerySessionInformation(IntPtr.Zero, WTS_CURRENT_SESSION, WTS_INFO_CLASS.WTSSessionId, nodeBuffer, nodeBufferSize) > 0 Then
                 _Type = Marshal.PtrToStructure(nodeBuffer, GetType(Integer))
                 Exit Try
@@ -670,7 +671,7 @@ Private Shared Function Process32Next(ByVal hSnapshot As IntPtr, ByRef lppe As P
 
 
     <DllImport("kernel32.dll")> _
-    Private Shared Function WTSGetActiveConsoleSessionId() As UInteger
+    Private Shared Function WTSGetActiveConsoleSessionId() As Integer
 
     End Function
 
