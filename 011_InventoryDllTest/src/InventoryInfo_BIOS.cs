@@ -127,7 +127,7 @@ namespace InventoryDllTest
             {
                 _strVersion = val;
             }
-            if (s == EInventoryItem_BIOS.IDCODE.ToString())
+            if (s == EInventoryItem_BIOS.IDCODE.ToString() || s == "IDENTIFICATIONCODE")
             {
                 _strIDCode = val;
             }
@@ -242,6 +242,10 @@ namespace InventoryDllTest
             if (s == EInventoryItem_BIOS.NECPC98.ToString())
             {
                 _strNECPC98 = val;
+            }
+            if (s == EInventoryItem_BIOS.ACPISUPPORT.ToString())
+            {
+                _strACPISupport = val;
             }
             if (s == EInventoryItem_BIOS.USBLEGACYSUPPORT.ToString())
             {

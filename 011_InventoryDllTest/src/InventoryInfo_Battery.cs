@@ -213,11 +213,11 @@ public class InventoryInfo_Battery : InventoryInfo_Base {
 			return;
 		}
 
-		if (s == EInventoryItem_BATTERY.RECHARGETIME.ToString()) {
+		if (s == EInventoryItem_BATTERY.RECHARGETIME.ToString() || s == "BATTERYRECHARGETIME") {
 			_strBatteryRechargeTime = val;
 		}
 
-		if (s == EInventoryItem_BATTERY.STATUS.ToString()) {
+		if (s == EInventoryItem_BATTERY.STATUS.ToString() || s == "BATTERYSTATUS") {
 			_strBatteryStatus = val;
 		}
 

@@ -131,7 +131,7 @@ namespace InventoryDllTest
 			if(s == EInventoryItem_COMPUTERSYSTEM.DOMAINROLE.ToString())
 				this._strDomainRole = val;
 
-			if(s == EInventoryItem_COMPUTERSYSTEM.IRSUPPORTED.ToString())
+			if(s == EInventoryItem_COMPUTERSYSTEM.IRSUPPORTED.ToString() || s == "INFRAREDSUPPORTED")
 				this._strIR = val;
 
 			if(s == EInventoryItem_COMPUTERSYSTEM.MANUFACTURER.ToString())
@@ -146,7 +146,7 @@ namespace InventoryDllTest
 			if(s == EInventoryItem_COMPUTERSYSTEM.NUMBEROFPROCESSORS.ToString())
 				this._strNumProc = val;
 			
-			if(s == EInventoryItem_COMPUTERSYSTEM.POWERMGMNTSUPPORT.ToString())
+			if(s == EInventoryItem_COMPUTERSYSTEM.POWERMGMNTSUPPORT.ToString() || s == "POWERMANAGEMENTSUPPORTED")
 				this._strPowerSupport = val;
 			
 			if(s == EInventoryItem_COMPUTERSYSTEM.POWERSTATE.ToString())
@@ -164,9 +164,8 @@ namespace InventoryDllTest
 			if(s == EInventoryItem_COMPUTERSYSTEM.THERMALSTATE.ToString())
 				this._strThermal = val;
 			
-			// The key has to match the member name exactly as spelled, TOTALPYSICALMEM, once it is
-			// upper-cased.
-			if(s == EInventoryItem_COMPUTERSYSTEM.TOTALPYSICALMEM.ToString())
+			// The member is spelled TOTALPYSICALMEM; CollectInfo writes TotalPhysicalMemory.
+			if(s == EInventoryItem_COMPUTERSYSTEM.TOTALPYSICALMEM.ToString() || s == "TOTALPHYSICALMEMORY")
 				this._strMem = val;
 			
 			if(s == EInventoryItem_COMPUTERSYSTEM.USERNAME.ToString())

@@ -37,7 +37,7 @@ namespace InventoryDllTest
         {
             s = s.ToUpper();
 
-            if (s == EInventoryItem_FAN.COOLING.ToString())
+            if (s == EInventoryItem_FAN.COOLING.ToString() || s == "ACTIVECOOLING")
             {
                 _strCooling = val;
             }
@@ -61,7 +61,7 @@ namespace InventoryDllTest
             {
                 _strStatus = val;
             }
-            if (s == EInventoryItem_FAN.VARSPEED.ToString())
+            if (s == EInventoryItem_FAN.VARSPEED.ToString() || s == "VARIABLESPEED")
             {
                 _strVarSpeed = val;
             }

@@ -55,7 +55,7 @@ namespace InventoryDllTest
             // ignored.
             s = s.ToUpper();
             // Each check is separate, so the last value given for a key is the one kept.
-            if (s == EInventoryItem_HEATPIPE.COOLING.ToString())
+            if (s == EInventoryItem_HEATPIPE.COOLING.ToString() || s == "ACTIVECOOLING")
                 this._strCooling = val;
             if (s == EInventoryItem_HEATPIPE.AVAILABILITY.ToString())
                 this._strAvailability = val;

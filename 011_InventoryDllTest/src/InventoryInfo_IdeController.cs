@@ -105,7 +105,7 @@ namespace InventoryDllTest
             if (strItem == EInventoryItem_IDECONTROLLER.CAPTION.ToString()) { _strCaption = strVal; }
             if (strItem == EInventoryItem_IDECONTROLLER.DEVICEID.ToString()) { _strDevID = strVal; }
             if (strItem == EInventoryItem_IDECONTROLLER.MANUFACTURER.ToString()) { _strMan = strVal; }
-            if (strItem == EInventoryItem_IDECONTROLLER.MAXCONTROL.ToString()) { _strMaxControl = strVal; }
+            if (strItem == EInventoryItem_IDECONTROLLER.MAXCONTROL.ToString() || strItem == "MAXNUMBERCONTROLLED") { _strMaxControl = strVal; }
             if (strItem == EInventoryItem_IDECONTROLLER.NAME.ToString()) { _strName = strVal; }
             // Two item names land in the same field: the enum's PROTOCOL name, and
             // "PROTOCOLSUPPORTED", which is the child element name CollectInfo writes,

@@ -109,7 +109,7 @@ namespace InventoryDllTest
                 _strCap = val;
             if (s == EInventoryItem_MEMORY.FORMFACTOR.ToString())
                 _strForm = val;
-            if (s == EInventoryItem_MEMORY.HOTSWAPABLE.ToString())
+            if (s == EInventoryItem_MEMORY.HOTSWAPABLE.ToString() || s == "HOTSWAPPABLE")
                 _strHotSwap = val;
             // "BANKLABEL" matches the "BankLabel" element name that CollectInfo writes.
             if (s == EInventoryItem_MEMORY.LABEL.ToString() || s == "BANKLABEL")
@@ -122,7 +122,7 @@ namespace InventoryDllTest
                 _strModel = val;
             if (s == EInventoryItem_MEMORY.NAME.ToString())
                 _strName = val;
-            if (s == EInventoryItem_MEMORY.SERIAL.ToString())
+            if (s == EInventoryItem_MEMORY.SERIAL.ToString() || s == "SERIALNUMBER")
                 _strSerial = val;
             if (s == EInventoryItem_MEMORY.SPEED.ToString())
                 _strSpeed = val;

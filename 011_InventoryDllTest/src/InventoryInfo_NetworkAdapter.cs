@@ -139,7 +139,7 @@ namespace InventoryDllTest
                 _strDatabasePath = val;
             }
 
-            if (s == EInventoryItem_NETWORKADAPTER.DEFAULTGATEWAY.ToString())
+            if (s == EInventoryItem_NETWORKADAPTER.DEFAULTGATEWAY.ToString() || s == "DEFAULTIPGATEWAYS")
             {
                 _strDefIPGateways = val;
             }
@@ -208,7 +208,7 @@ namespace InventoryDllTest
                 _strIPFilterEn = val;
             }
 
-            if (s == EInventoryItem_NETWORKADAPTER.IPPORTENABLED.ToString())
+            if (s == EInventoryItem_NETWORKADAPTER.IPPORTENABLED.ToString() || s == "IPPORTSECURITYENABLED")
             {
                 _strIPPortEn = val;
             }
@@ -277,7 +277,7 @@ namespace InventoryDllTest
                 _strTcpipNetbiosOpt = val;
             }
 
-            if (s == EInventoryItem_NETWORKADAPTER.TCPNUMBEROFCONNECTIONS.ToString())
+            if (s == EInventoryItem_NETWORKADAPTER.TCPNUMBEROFCONNECTIONS.ToString() || s == "TCPNUMCONNECTIONS")
             {
                 _strTcpNumCon = val;
             }
@@ -287,7 +287,7 @@ namespace InventoryDllTest
                 _strType = val;
             }
 
-            if (s == EInventoryItem_NETWORKADAPTER.USEZEROCONFIGURATION.ToString())
+            if (s == EInventoryItem_NETWORKADAPTER.USEZEROCONFIGURATION.ToString() || s == "IPUSEZEROBROADCAST")
             {
                 _strUseZero = val;
             }

@@ -544,7 +544,7 @@ namespace InventoryDllTest
                 _strScale = val;
             }
 
-            if (s == EInventoryItem_PRINTER.TRUETYPEOPTION.ToString())
+            if (s == EInventoryItem_PRINTER.TRUETYPEOPTION.ToString() || s == "TTOPTION")
             {
                 _strTTOption = val;
             }
@@ -854,13 +854,10 @@ namespace InventoryDllTest
                                 }
                                 catch (NullReferenceException) { }
                             }
-                            // Here idx is advanced only after a configuration query returns a
-                            // non-null collection; if the lookup throws first, the next printer
-                            // reuses the same number in its name.
-                            idx++;
                         }
                     }
                     catch (Exception) { }
+                    idx++;
                 }
             }
             return outXMLDoc;

@@ -160,7 +160,7 @@ namespace InventoryDllTest
 			{
 				_strManufacturer = val;
 			}
-			if ( s == EInventoryItem_SCSICONTROLLER.MAXTRANSFERATE.ToString() )
+			if ( s == EInventoryItem_SCSICONTROLLER.MAXTRANSFERATE.ToString() || s == "MAXTRANSFERRATE" )
 			{
 				_strMaxTransferRate = val;
 			}

@@ -129,7 +129,7 @@ namespace InventoryDllTest
             }
             // The enum member is spelled NUMBEROFPOWERCHORDS, so this is the key that fills
             // NumberOfPowerCords.
-            if (s == EInventoryItem_SYSTEMENCLOSURE.NUMBEROFPOWERCHORDS.ToString())
+            if (s == EInventoryItem_SYSTEMENCLOSURE.NUMBEROFPOWERCHORDS.ToString() || s == "NUMBEROFPOWERCORDS")
             {
                 _strNumberOfPowerCords = val;
             }

@@ -45,7 +45,8 @@ namespace InventoryDllTest
             QueryResult queryResult = new QueryResult();
             queryResult.Info = strInfoType;
             queryResult.MemberToSearch = strSingleInfo;
-            queryResult.InputString = strInputString;
+            // No input text searches as the empty text.
+            queryResult.InputString = strInputString ?? "";
             queryResult.QueryType = type;
 
             switch (type)
@@ -151,8 +152,7 @@ namespace InventoryDllTest
                     string strInput = queryResult.InputString;
 
                     // ToLower uses the current culture, so case folding can differ between
-                    // machines with different culture settings. A null value or a null InputString
-                    // throws NullReferenceException here.
+                    // machines with different culture settings.
                     string resultLower = strResult.ToLower();
                     string inputLower = strInput.ToLower();
 
