@@ -96,7 +96,7 @@ Partial Public Class clsComputerLoggingV2
                 ' Position starts at -1 and the check sits at the bottom of the loop, so at least
                 ' one item is always read. The loop ends when the helper leaves Position at -1
                 ' after a call.
-                TempData = clsComputerLoggingV2.GetNextSplitItem(UncompressedData, Chr(2), Position)
+                TempData = GetNextSplitItem(UncompressedData, Chr(2), Position)
                 ' An empty item, such as two separators in a row, is skipped without creating a
                 ' computer entry.
                 If TempData.Length <> 0 Then

@@ -78,10 +78,10 @@ Partial Public Class clsComputerLoggingV2
                         ' is ignored.
                         For currentIndex = 0 To currentSetOfEvents.Count - 1 'Loops through each log
                             If currentSetOfEvents.Item(currentIndex).LogType = ComputerLogTypeV2.OnlineHeartbeatStart Then
-                                currentIndexesOfVar(varTypes.Online).Add(currentIndex)
+                                currentIndexesOfVar(varTypes.heartbeatstart).Add(currentIndex)
                             End If
                             If currentSetOfEvents.Item(currentIndex).LogType = ComputerLogTypeV2.OnlineHeartbeatEnd Then
-                                currentIndexesOfVar(varTypes.Offline).Add(currentIndex)
+                                currentIndexesOfVar(varTypes.heartbeatend).Add(currentIndex)
                             End If
                             If currentSetOfEvents.Item(currentIndex).LogType = ComputerLogTypeV2.Startup Then
                                 currentIndexesOfVar(varTypes.Startup).Add(currentIndex)

@@ -443,7 +443,7 @@ Partial Public Class clsComputerLoggingV2
             m_ComputerLogs.Add(p_Log)
             p_Log = Nothing
 
-            ' Marks the collection as needing to be saved. Sorting through GetAllLogAsString
+            ' Marks the collection as needing to be saved. Sorting through Item
             ' reorders the list without setting this flag.
             m_HasChanges = True
 
@@ -467,7 +467,7 @@ Partial Public Class clsComputerLoggingV2
         End Sub
 
 
-        Public ReadOnly Property GetAllLogAsString(ByVal p_SortList As Boolean) As String
+        Default Public ReadOnly Property Item(ByVal p_SortList As Boolean) As String
             Get
 
                 Dim t_String As New System.Text.StringBuilder

@@ -36,6 +36,7 @@ Partial Public Class clsComputerLoggingV2
 #Region "Member Variables"
     Private m_LogFileLocation As String = ""
     Private m_ComputerList As New Generic.List(Of clsComputerLogsV2)
+    Private m_SplitString As String = ChrW(2)
 
 #End Region
 
