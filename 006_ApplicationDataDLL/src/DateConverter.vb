@@ -141,10 +141,10 @@ Public Class DateConverter
             'ok it is a hirji date
             If (Not IsGreg(p_HirjiDate)) Then 'this is for in the current system if a hirji date is put and we want to convert it to greg then if greg year is between 1900 and 2100 then consider it as a greg date
                 'parse it as hirji date
-                arCul.DateTimeFormat.Calendar = h
-                ' The shared ar-SA format is given the Hijri calendar just before parsing, so the
-                ' text is read as Hijri. Formatting with en-GB then writes Gregorian fields.
-                Return (DateTime.Parse(p_HirjiDate, arCul.DateTimeFormat, DateTimeStyles.AllowWhiteSpaces).ToString("yyyy-MM-dd HH:mm:ss", enCul.DateTimeFormat))
+                ' The fields are read with en-GB and taken as Hijri year, month and day by the Hijri
+                ' calendar itself (Mono's ar-SA takes no HijriCalendar), then written as Gregorian.
+                Dim l_Read As DateTime = DateTime.Parse(p_HirjiDate, enCul.DateTimeFormat, DateTimeStyles.AllowWhiteSpaces)
+                Return h.ToDateTime(l_Read.Year, l_Read.Month, l_Read.Day, l_Read.Hour, l_Read.Minute, l_Read.Second, 0).ToString("yyyy-MM-dd HH:mm:ss", enCul.DateTimeFormat)
             Else
                 ' A date already in the Gregorian range is returned as typed, without
                 ' reformatting.
@@ -163,10 +163,9 @@ Public Class DateConverter
         Try
             If (IsGreg(p_GregDate)) Then 'ok it is a gregorian date
                 'parse it as greg date
-                arCul.DateTimeFormat.Calendar = h
-                ' Parsed with en-GB, then formatted with the ar-SA format whose calendar was just
-                ' set to Hijri, so the year, month and day are Hijri values.
-                Return (DateTime.Parse(p_GregDate, enCul.DateTimeFormat, DateTimeStyles.AllowWhiteSpaces).ToString("yyyy-MM-dd HH:mm:ss", arCul.DateTimeFormat))
+                ' Parsed with en-GB; the year, month and day are the Hijri calendar's own values.
+                Dim l_Read As DateTime = DateTime.Parse(p_GregDate, enCul.DateTimeFormat, DateTimeStyles.AllowWhiteSpaces)
+                Return h.GetYear(l_Read).ToString("0000") & "-" & h.GetMonth(l_Read).ToString("00") & "-" & h.GetDayOfMonth(l_Read).ToString("00") & l_Read.ToString(" HH:mm:ss", enCul.DateTimeFormat)
             Else
                 ' Unparsable text or a year outside 1900 to 2100 is returned unchanged here, not
                 ' as an empty string.

@@ -61,6 +61,7 @@ Public Class clsAcceptableUsePolicies
                 If String.Compare(signature.Username, p_Username, True) = 0 Then
                     signature.ComputerName = p_ComputerName
                     signature.TimeStamp = p_TimeStamp
+                    m_ListNeedsSaving = True
                     Exit Sub
                 End If
             Next

@@ -114,7 +114,7 @@ Partial Public Class clsApplicationData
         On Error Resume Next
         ' Errors are swallowed. If the write fails, no error is raised and the previous registry
         ' value stays. Writing under HKEY_LOCAL_MACHINE usually needs administrative rights.
-        My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Taltetra Solutions Ltd\TaltetraV3", "Theme", m_Theme, Microsoft.Win32.RegistryValueKind.String)
+        My.Computer.Registry.SetValue("HKEY_LOCAL_MACHINE\SOFTWARE\Taltetra Solutions Ltd\TaltetraV3", "Theme", CInt(m_Theme).ToString, Microsoft.Win32.RegistryValueKind.String)
     End Sub
 
     Public Sub SaveDebuggingSettings()

@@ -90,6 +90,7 @@ Public Class clsUSBStickTracking
                 m_tmrSaveChanges.Start()
 
                 ReadToOrWriteToTextFile(m_SaveFileLocation, m_Server.Serialise, ReadOrWrite.WriteNew, False)
+                m_ChangesNeedSaving = False
 
             End Using
         Catch ex As Exception
