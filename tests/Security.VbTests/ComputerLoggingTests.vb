@@ -35,6 +35,9 @@ Public Class ComputerLoggingTests
             LineV2(clsComputerLoggingV2.ComputerLogTypeV2.Logoff, "PC1", day, "10:10:00", "alice"),
             LineV2(clsComputerLoggingV2.ComputerLogTypeV2.Shutdown, "PC1", day, "10:20:00", "")}))
         client.AddLogToCache(clsComputerLoggingV2.ComputerLogTypeV2.Logon, "bob", "", "S2", "PC2")
+        ' The heartbeat logs the seconds of uptime since the client began counting (kernel32 QueryPerformanceCounter).
+        Threading.Thread.Sleep(1100)
+        Assert.True(client.GenerateEntryForOnlineTimeSinceLastUpdate() >= 1)
         client.SaveLogCache(True, True)
         Assert.Equal("", client.GetAllCachedLogs(False))
         client.LoadLogCache()
@@ -97,6 +100,8 @@ Public Class ComputerLoggingTests
         Assert.False(logging.ClientSide.SetIsIdle(True))
         logging.InvokeOnlineTimeAndIdleTimeNow()
         Assert.Equal(2, times.Count)
+        Assert.True(times(0) > 0)
+        Assert.True(logging.ClientSide.IsIdle)
 
         ' The console asks the server through ReportDataNeeded and fills its tree.
         AddHandler logging.ReportDataNeeded, Sub(request As String, ByRef answer As String) answer = server.GetDataForReport(request)
