@@ -216,6 +216,55 @@ Partial Public Class clsApplicationData
         End Sub
 
         ''' <summary>
+        ''' The resultant set of policies for a machine and user: the groups they are in, the
+        ''' policies of those groups active now (an enabled one from the week's start, a scheduled
+        ''' one from its schedule's start), then the applied actions and group settings.
+        ''' </summary>
+        Public Sub CalculateResultantSetOfPolicies(ByVal pComputerName As String, ByVal pUserName As String, ByVal pADGroups As List(Of String), ByVal pIPAddress As List(Of String), ByVal pMACAddress As List(Of String), ByVal pOperatingSystem As String, ByVal pTaltetraVersion As String, ByVal pFullName As String, ByVal p_HostName As String, ByVal p_WindowsSessionID As String, ByVal p_TypeOfClient As String, ByVal p_DomainName As String)
+            m_ComputerName = pComputerName : m_Username = pUserName : m_ADGroups = pADGroups : m_IPAddress = pIPAddress : m_MACAddress = pMACAddress
+            m_OperatingSystem = pOperatingSystem : m_TaltetraVersion = pTaltetraVersion : m_FullName = pFullName : m_HostName = p_HostName
+            m_WindowsSessionID = p_WindowsSessionID : m_TypeOfClient = p_TypeOfClient : m_DomainName = p_DomainName
+            For Each l_List In {m_AppliedAllowListPolicies, m_AppliedBlockListPolicies, m_AppliedWhiteListPolicies, m_AppliedActionListPolicies, m_AppliedSettingsListPolicies, m_AppliedFirewallListPolicies, m_AppliedMimeListPolicies}
+                l_List.Clear()
+            Next
+            m_AppliedGroups.Clear()
+            Dim l_TimeNow As Integer = m_ReferenceToApplicationData.WakeOnLanTimes.TaltetraTimeNow
+            For Each l_Group In m_ReferenceToApplicationData.Groups.GroupsList
+                If Not l_Group.isUserInGroup(m_ComputerName, m_Username, m_ADGroups, m_IPAddress, m_MACAddress, m_OperatingSystem, m_TaltetraVersion, m_FullName, m_HostName, m_WindowsSessionID, m_TypeOfClient, m_DomainName) Then Continue For
+                m_AppliedGroups.Add(l_Group.GroupNameAndType.GroupName)
+                For Each l_GroupPolicy In l_Group.GroupPolicies
+                    If Not l_Group.isGroupPolicyActiveNow(l_GroupPolicy.PolicyName, l_TimeNow) Then Continue For
+                    Dim l_BecameActive As Integer = 0
+                    For Each l_Schedule In l_GroupPolicy.PolicySchedules
+                        If l_GroupPolicy.PolicyStatus = PolicyState.Scheduled AndAlso l_Schedule.StartTime <= l_TimeNow AndAlso l_Schedule.EndTime > l_TimeNow Then l_BecameActive = l_Schedule.StartTime
+                    Next
+                    Dim l_PolicyID As Integer = m_ReferenceToApplicationData.Policies.GetPolicyIDFromName(l_GroupPolicy.PolicyName)
+                    If l_PolicyID > -1 Then AddPolicyToAppliedPolicies(l_PolicyID, l_Group.GroupPriority, m_ReferenceToApplicationData.Policies.PolicyList(l_PolicyID).PolicyType, l_BecameActive)
+                Next
+            Next
+            CalculateAppliedActionsForResultantSetOfPolicies(True)
+            CalculateAppliedGroupSettingsForResultantSetOfPolicies()
+        End Sub
+
+        Public ReadOnly Property AppliedGroups() As List(Of String)
+            Get
+                Return m_AppliedGroups
+            End Get
+        End Property
+
+        Public ReadOnly Property DisableInternet() As Boolean
+            Get
+                Return m_DisableInternet
+            End Get
+        End Property
+
+        Public ReadOnly Property GroupSettings() As clsGroupSettings
+            Get
+                Return m_GroupSettings
+            End Get
+        End Property
+
+        ''' <summary>
         ''' Pairs one group setting with the priority of the policy that set it. The
         ''' parameterless constructor leaves GroupSetting at the enum's zero value. Both
         ''' constructors leave GroupSettingEnabled False and GroupSettingParameters "".

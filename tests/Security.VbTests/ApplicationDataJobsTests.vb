@@ -4,7 +4,7 @@ Imports Reservation = ApplicationDataDLL.clsRoomBooking.clsReservation
 Imports BookingType = ApplicationDataDLL.clsApplicationData.clsTaltetraSettings.clsRoomBookingSettings.AllowedBookingTypes
 Imports DriveData = ApplicationDataDLL.clsUSBStickTracking.clsKnownUSBstick.DriveData
 
-' Jobs A11-A19 of 006; several keep files in Data beside the running assembly, so they run in the data collection.
+' Jobs A6 and A11-A19 of 006; several keep files in Data beside the running assembly, so they run in the data collection.
 <Collection("ApplicationData")>
 Public Class ApplicationDataJobsTests
 
@@ -20,6 +20,35 @@ Public Class ApplicationDataJobsTests
         data.LoadPolicies("", False)
         Return data
     End Function
+
+    <Fact>
+    Public Sub A6_AppliedPolicies_ResultantSetForAMachineAndUser()
+        Dim data = LoadedData()
+        data.Policies.AddNewPolicy("No web", PolicyType.Action)
+        data.Policies.GetPolicyDetails("No web").AddActionItem(clsXMLSerialise.Serialise(New clsApplicationData.clsPolicies.clsPolicy.clsActionListItem(data, PolicyActionType.Disable_Internet, -1, -1, "", "test")))
+        data.Policies.AddNewPolicy("Quiet desktop", PolicyType.Setting)
+        data.Policies.GetPolicyDetails("Quiet desktop").AddSettingItem(clsXMLSerialise.Serialise(New clsApplicationData.clsPolicies.clsPolicy.clsSettingListItem(data, GroupSettingType.HideWorkstationIcon, "", "test")))
+        Dim group As New clsApplicationData.clsGroups.clsGroup
+        group.SetReferenceToApplicationData(data)
+        group.GroupNameAndType.GroupName = "Science"
+        group.GroupNameAndType.GroupType = GroupType.UserGroup
+        data.Groups.AddNewGroup(group)
+        group.AddGroupMember("alice", FilterType.Username)
+        group.AddGroupPolicy("No web", PolicyState.Enabled)
+        group.AddGroupPolicy("Quiet desktop", PolicyState.Enabled)
+
+        Dim none As New List(Of String)
+        Dim applied = data.AppliedPolicies
+        applied.CalculateResultantSetOfPolicies("PC1", "alice", none, none, none, "", "", "", "", "", "", "")
+        Assert.Contains("Science", applied.AppliedGroups)
+        Assert.True(applied.DisableInternet)
+        Assert.True(applied.GroupSettings.HideWorkstationIcon)
+
+        applied.CalculateResultantSetOfPolicies("PC1", "bob", none, none, none, "", "", "", "", "", "", "")
+        Assert.DoesNotContain("Science", applied.AppliedGroups)
+        Assert.False(applied.DisableInternet)
+        Assert.False(applied.GroupSettings.HideWorkstationIcon)
+    End Sub
 
     <Fact>
     Public Sub A11_PrintCredits_ChargeGiveSaveLoadRemove()
