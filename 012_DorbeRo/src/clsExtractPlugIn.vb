@@ -213,14 +213,14 @@ Public Class clsExtractPlugIn
 
     Public Function DoesPlugInMatchRules(ByVal strHTMLContent As String, ByVal strBodyExpMatch As String, ByVal strHeadExpMatch As String) As Boolean
         'Extract the Body
-        Dim strBodyContent As String = Me.GetSingleContent(strHeadExpMatch, strHTMLContent)
+        Dim strBodyContent As String = Me.GetSingleContent("<body.*?>((.|\n)*?)</body>", strHTMLContent)
         Dim bReturnValue As Boolean = True
 
         If Me.DoesContentMatch(strBodyExpMatch, strBodyContent) = False Then bReturnValue = False
 
         'Extract the Head
         If bReturnValue = True Then
-            Dim strHeadContent As String = Me.GetSingleContent("<head.*?>(.|\n)*?</head>", strHTMLContent)
+            Dim strHeadContent As String = Me.GetSingleContent("<head.*?>((.|\n)*?)</head>", strHTMLContent)
             If Me.DoesContentMatch(strHeadExpMatch, strHeadContent) = False Then bReturnValue = False
         End If
 

@@ -150,7 +150,7 @@ Public Class clsLanguageResources
     ''' Matching on the English text is case-sensitive. A missing translation falls back to the
     ''' English text. A phrase not found is added to the list and saved later.
     ''' </summary>
-    Public Function GetPhrase(pEnglishPhraseToTranslate As String, pVariables() As String) As String
+    Public Function GetPhrase(pEnglishPhraseToTranslate As String, ParamArray pVariables() As String) As String
         Try
             If String.IsNullOrEmpty(pEnglishPhraseToTranslate) Then
                 Return ""
@@ -407,7 +407,7 @@ Public Class clsLanguageResources
 
             Dim pBuffer As New StringBuilder
             For i As Integer = 0 To pMasterPhraseList.Count - 1
-                pBuffer.AppendLine(pMasterPhraseList(i).GetPhrasesAsString)
+                pBuffer.Append(pMasterPhraseList(i).GetPhrasesAsString & vbCrLf)
             Next
             System.IO.File.WriteAllText(sLanguageFile, pBuffer.ToString)
 

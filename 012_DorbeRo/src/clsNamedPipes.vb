@@ -28,7 +28,7 @@ Public Class clsNamedPipes
     Private m_SendMessageToServerLockObject As New Object
     Private WithEvents m_TMRCloseStreamIfStuck As Timers.Timer
 
-    Private m_SendMessageToServerStream As IO.FileStream
+    Private m_SendMessageToServerStream As IO.Stream
     Private m_SendMessageToServerHandle As Microsoft.Win32.SafeHandles.SafeFileHandle
     Private m_SendMessageToServerHandleReply As String = ""
 #End Region
@@ -161,7 +161,7 @@ Public Class clsNamedPipes
     Public Class PipeClient
         Public sessionID As Integer = -1
         Public handle As Microsoft.Win32.SafeHandles.SafeFileHandle = Nothing
-        Public stream As FileStream = Nothing
+        Public stream As Stream = Nothing
         Public connectionTime As Integer = Environment.TickCount
     End Class
 
@@ -198,37 +198,7 @@ Public Class clsNamedPipes
         dacl = "D:(A;;GA;;;S-1-1-0)"
         sa = New SECURITY_ATTRIBUTES
 
-        'Updated code chops out SDDL code and instead builds DACL as empty DACL on Windows XP (basically gives full access)
-        'and an everyone ACE (runs in low integrity) on Windows Vista or later.
         Try
-            sa = New SECURITY_ATTRIBUTES
-            If m_WindowsVersion < 6 Then
-                pSecurityDescriptor = Marshal.AllocHGlobal(secIntpSD)
-                retVal = InitializeSecurityDescriptor(pSecurityDescriptor, secIntTest)
-
-                If retVal <> 0 Then
-                    retVal = SetSecurityDescriptorDacl(pSecurityDescriptor, True, 0, False)
-                End If
-            Else
-                Dim sSDDL As String = sacl + dacl
-                Dim iSDDLRevision As Int32 = 1
-                Dim secSDSize As UInt32 = 0
-                retVal = ConvertStringSecurityDescriptorToSecurityDescriptor(sSDDL, iSDDLRevision, pSecurityDescriptor, secSDSize)
-
-                If retVal <> 1 Then
-                    pSecurityDescriptor = Marshal.AllocHGlobal(secIntpSD)
-                    retVal = InitializeSecurityDescriptor(pSecurityDescriptor, secIntTest)
-
-                    If retVal <> 0 Then
-                        retVal = SetSecurityDescriptorDacl(pSecurityDescriptor, True, 0, False)
-                    End If
-                End If
-            End If
-
-            sa.nLength = Convert.ToUInt32(Marshal.SizeOf(sa))
-            sa.bInheritHandle = 0
-            sa.lpSecurityDescriptor = pSecurityDescriptor
-
             ' main listener
             While True
                 'Original nMaxInstances was 1
@@ -237,31 +207,22 @@ Public Class clsNamedPipes
                 ' than 262144 then the .net code will send message then send another packet of 0 bytes to the
                 ' pipe client so it can recognize we are all done sending
                 'Max Instances is 255
-                'Pipe mode: message type (&H4) and message read mode (&H2)
+                'Pipe mode: byte (the only mode Mono has); the framing above marks the end of a message
 
-                nextClientHandle = CreateNamedPipe(m_pipeName, DUPLEX Or FILE_FLAG_OVERLAPPED, &H4UI Or &H2UI Or PIPE_WAIT, 255, BUFFER_SIZE, BUFFER_SIZE, 0, sa)
-
-                If nextClientHandle.IsInvalid Then
-                    'Pipe not made do not come normally here, only come here if pipe no longer needs to run
-                    Exit While
-                End If
+                Dim oServerStream As New Pipes.NamedPipeServerStream(m_pipeName.Substring(9), Pipes.PipeDirection.InOut, Pipes.NamedPipeServerStream.MaxAllowedServerInstances, Pipes.PipeTransmissionMode.Byte, Pipes.PipeOptions.None, BUFFER_SIZE, BUFFER_SIZE)
 
                 'Wait for a Client to contact the Created Pipe
-                handleCounter = ConnectNamedPipe(nextClientHandle, IntPtr.Zero)
-
-                If handleCounter = 0 Then
-                    'Pipe not connected, do not come normally here, only come here if pipe no longer needs to run
-                    Exit While
-                End If
+                oServerStream.WaitForConnection()
 
                 If m_StopPipe = True Then
                     'This should never be hit but appears sometimes when .net is being overly aggressive
+                    oServerStream.Dispose()
                     Exit While
                 End If
 
                 'Create a Pipe Client Object and Set the Handle
                 Dim client As New PipeClient()
-                client.handle = nextClientHandle
+                client.stream = oServerStream
 
                 'Add Pipe Client Object to the List that Handles the Various Client Handles
                 'So we can close them when the application closes
@@ -530,7 +491,6 @@ Public Class clsNamedPipes
 
         Try
             client = CType(clientObj, PipeClient)
-            client.stream = New FileStream(client.handle, FileAccess.ReadWrite, BUFFER_SIZE, True)
             'Allow the client stream to be mutiple blocks of 256k's
 
             Dim msg As String = ""
@@ -714,11 +674,14 @@ Public Class clsNamedPipes
                 'If the pipe is busy wait some amount of time for a pipe to free up
                 ' Open the existing pipe and assing it to the pHandle variable
                 ' we wait the longest since if the server can be slammed with request we are waiting for it to be free
-                m_SendMessageToServerHandle = CreateFile(strPipeName, GENERIC_READ Or GENERIC_WRITE, 0, IntPtr.Zero, OPEN_EXISTING, FILE_FLAG_OVERLAPPED, IntPtr.Zero)
-
-                If Not m_SendMessageToServerHandle.IsInvalid Then
+                Dim oPipe As New Pipes.NamedPipeClientStream(".", strPipeName.Substring(9), Pipes.PipeDirection.InOut)
+                Try
+                    oPipe.Connect(100)
+                    m_SendMessageToServerStream = oPipe
                     Exit Do
-                End If
+                Catch ex As Exception
+                    oPipe.Dispose()
+                End Try
 
                 Dim errorId As Integer = Marshal.GetLastWin32Error()
 
@@ -732,9 +695,6 @@ Public Class clsNamedPipes
             Loop
 
             If strPipeMessage.Length <> 0 Then
-
-                'Must increment the buffer size here to BUFFER_SIZE to be able to send data to Client
-                m_SendMessageToServerStream = New FileStream(m_SendMessageToServerHandle, FileAccess.ReadWrite, BUFFER_SIZE, True)
 
                 ' if there is a message written by the client
                 Dim bytes As Byte() = System.Text.Encoding.UTF8.GetBytes(strPipeMessage)

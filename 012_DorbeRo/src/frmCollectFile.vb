@@ -31,11 +31,11 @@ Public Class frmCollectFile
             If CheckBoxX1.Checked = True Then
                 ' CreateDirectory leaves an existing folder as it is, so this can run on every
                 ' click.
-                If System.IO.File.Exists(TextBoxX1.Text) = False Then
+                If System.IO.Directory.Exists(TextBoxX1.Text) = False Then
                     System.IO.Directory.CreateDirectory(TextBoxX1.Text)
                 End If
             Else
-                If System.IO.File.Exists(TextBoxX2.Text) = False Then
+                If System.IO.Directory.Exists(TextBoxX2.Text) = False Then
                     System.IO.Directory.CreateDirectory(TextBoxX2.Text)
                 End If
             End If
@@ -53,7 +53,7 @@ Public Class frmCollectFile
             m_FileSvr.NumClientsDone = 0
             m_FileSvr.NumClientsTotal = 0
 
-            m_FileSvr.Direction = FileTransferDll.FileDirection.FT_OUT
+            m_FileSvr.Direction = FileTransferDll.FileDirection.RECV
 
             'Set up the port, folder and file name which we will want to collect on the other end
             m_FileSvr.Port = GetSparePort(30020)
@@ -177,12 +177,12 @@ Public Class frmCollectFile
         Dim DestFolder As String = ""
         Try
             If CheckBoxX1.Checked = True Then
-                If System.IO.File.Exists(TextBoxX1.Text) = False Then
+                If System.IO.Directory.Exists(TextBoxX1.Text) = False Then
                     System.IO.Directory.CreateDirectory(TextBoxX1.Text)
                 End If
                 DestFolder = TextBoxX1.Text
             Else
-                If System.IO.File.Exists(TextBoxX2.Text) = False Then
+                If System.IO.Directory.Exists(TextBoxX2.Text) = False Then
                     System.IO.Directory.CreateDirectory(TextBoxX2.Text)
                 End If
                 DestFolder = TextBoxX2.Text
@@ -218,9 +218,8 @@ Public Class frmCollectFile
 
         'Add ability to ask for more files
         If NumClientsTotal = NumClientsDone Then
-            ' This also applies when no clients are counted yet, for example right after the
-            ' counters are reset.
-            If Me.BTNCollect.Enabled = False Then Me.BTNCollect.Enabled = True
+            ' Not while no client is counted yet, for example right after the counters are reset.
+            If NumClientsTotal > 0 AndAlso Me.BTNCollect.Enabled = False Then Me.BTNCollect.Enabled = True
         Else
             If Me.BTNCollect.Enabled = True Then Me.BTNCollect.Enabled = False
         End If
