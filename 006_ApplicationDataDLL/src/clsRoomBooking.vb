@@ -301,7 +301,7 @@ Public Class clsRoomBooking
                                 'we are already inside this appointment so must be in the warning time
                                 'just do the logoff
                                 If (localReservation.GetEndTime - currentDateTime.TimeOfDay).TotalMilliseconds < MILLISECONDS_IN_A_MINUTE Then
-                                    SendLogOffEvent((currentDateTime.TimeOfDay - localReservation.GetEndTime).TotalMilliseconds, localReservation.ReservationAsString)
+                                    SendLogOffEvent((localReservation.GetEndTime - currentDateTime.TimeOfDay).TotalMilliseconds, localReservation.ReservationAsString)
                                 Else
                                     SendLogOffWarning(CInt((localReservation.GetEndTime - currentDateTime.TimeOfDay).TotalMilliseconds), localReservation.GetPassword, localReservation.OverridePass)
                                     Dim appE As New roomEvent

@@ -96,6 +96,15 @@ Public Class ApplicationDataJobsTests
         Dim client As New clsRoomBooking(send)
         client.UpdateReservations(clsXMLSerialise.Serialise(New List(Of Reservation) From {ending}), False)
         Assert.StartsWith("WARNLOGOFF" & Chr(1), messages.Single())
+        client.ClearAndStop()
+
+        ' One ending within the minute logs off now, saying how many milliseconds are left.
+        messages.Clear()
+        Dim last As New Reservation(now.TimeOfDay.Subtract(TimeSpan.FromMinutes(30)), now.TimeOfDay.Add(TimeSpan.FromSeconds(30)), now.Date, -1, "pw", BookingType.Single_PC, "a@b", "alice", "ov", 10, "PC1")
+        client = New clsRoomBooking(send)
+        client.UpdateReservations(clsXMLSerialise.Serialise(New List(Of Reservation) From {last}), False)
+        Dim left = CDbl(messages.Single().Split(Chr(1), Chr(2))(1))
+        Assert.InRange(left, 1, 30000)
 
         ' A drop-in session granted by the server logs off on the timer when its time is up.
         messages.Clear()
