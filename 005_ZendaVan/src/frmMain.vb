@@ -451,11 +451,11 @@ Public Class frmMain
 
             If File.Exists(foundMSi) Then
                 ' ToUpper makes the package-name checks ignore case in the chosen path.
-                If foundMSi.ToUpper.Contains("IMPEROCLIENT") Then
+                If foundMSi.ToUpper.Contains("TALTETRACLIENT") Then
                     MessageBoxEx.Show(Me, LanguageResource.GetPhrase("Important Notice") & vbNewLine & vbNewLine & LanguageResource.GetPhrase("Taltetra uses the Microsoft .NET 2 Framework, if the remote computer doesn't have this installed then please install .NET 2 SP2 or Taltetra will not function"), "Taltetra - " & LanguageResource.GetPhrase("Install MSi"), MessageBoxButtons.OK, MessageBoxIcon.Information)
                 End If
 
-                If foundMSi.ToUpper.Contains("IMPEROSERVER") Then
+                If foundMSi.ToUpper.Contains("TALTETRASERVER") Then
                     MessageBoxEx.Show(Me, LanguageResource.GetPhrase("Important Notice") & vbNewLine & vbNewLine & _
                                       LanguageResource.GetPhrase("You are trying to remotely install Taltetra Server which is not allowed. You have probably chosen this by mistake, please try again"), _
                                       "Taltetra - " & LanguageResource.GetPhrase("Install MSi"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
@@ -472,7 +472,7 @@ Public Class frmMain
                     Exit Sub
                 End If
 
-                If foundMSi.ToUpper.Contains("IMPEROCLIENT") Then
+                If foundMSi.ToUpper.Contains("TALTETRACLIENT") Then
                     'Get the Taltetra server IP address
                     frmEnterServerIP.ShowDialog(Me)
 
