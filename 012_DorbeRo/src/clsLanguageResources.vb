@@ -150,7 +150,7 @@ Public Class clsLanguageResources
     ''' Matching on the English text is case-sensitive. A missing translation falls back to the
     ''' English text. A phrase not found is added to the list and saved later.
     ''' </summary>
-    Public Function GetPhrase(pEnglishPhraseToTranslate As String, pVariables() As String) As String
+    Public Function GetPhrase(pEnglishPhraseToTranslate As String, ParamArray pVariables() As String) As String
         Try
             If String.IsNullOrEmpty(pEnglishPhraseToTranslate) Then
                 Return ""
