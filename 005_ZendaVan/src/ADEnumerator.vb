@@ -78,7 +78,8 @@ Public Class ADEnumerator
 
     ''' <summary>
     ''' p_ComputerList holds clsADaccess' entries: LDAP path, name and operating system, split by
-    ''' Chr(0). A computer already under its unit is not added twice.
+    ''' Chr(0); the name is taken from the path through clsAdEntry. A computer already under its unit
+    ''' is not added twice.
     ''' </summary>
     Private Sub AddComputers(ByVal p_Domain As String, ByVal p_ComputerList As List(Of String))
         If m_Tree.InvokeRequired Then
@@ -95,11 +96,15 @@ Public Class ADEnumerator
             For Each lItem In p_ComputerList
                 Dim lParts() As String = Split(lItem, Chr(0))
                 Dim lPath As String = lParts(0)
-                Dim lName As String = lParts(1)
-
-                ' The units between the computer and the domain, outermost first.
                 Dim lDN As String = lPath.Substring(lPath.LastIndexOf("/") + 1)
                 Dim lRDNs() As String = Split(lDN, ",")
+
+                ' The computer's name from its "CN=" part, whatever case the server writes it in.
+                Dim lEntry As New clsAdEntry(lRDNs(0), "computer", lPath)
+                lEntry.Param1 = lParts(2)
+                Dim lName As String = lEntry.ItemName
+
+                ' The units between the computer and the domain, outermost first.
                 Dim lParent As DevComponents.AdvTree.Node = lDomainNode
                 For r As Integer = lRDNs.Length - 1 To 1 Step -1
                     If lRDNs(r).ToUpper.StartsWith("DC=") Then Continue For
@@ -114,8 +119,6 @@ Public Class ADEnumerator
                     If lNode.Name = lName Then lExisting = lNode
                 Next
                 If lExisting Is Nothing Then
-                    Dim lEntry As New clsAdEntry("CN=" & lName, "computer", lPath)
-                    lEntry.Param1 = lParts(2)
                     Dim lPC As New DevComponents.AdvTree.Node
                     lPC.Name = lName
                     lPC.Text = lName

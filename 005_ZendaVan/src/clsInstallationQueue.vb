@@ -184,7 +184,7 @@ Public Class clsInstallationQueue
             For d As Integer = 0 To m_Installations.Count - 1
                 Dim t As New System.Threading.Thread(AddressOf Me.InstallThread)
                 t.IsBackground = True
-                t.Name = m_Installations.Item(0).ComputerName
+                t.Name = m_Installations.Item(d).ComputerName
                 t.Start(New Object() {m_Installations.Item(d).ComputerName, m_Installations.Item(d).MSiLocation, m_Installations.Item(d).MSiParams})
                 m_InstallationThreads.Add(t)
                 t = Nothing

@@ -60,7 +60,7 @@ Public Class frmAddActiveDirectory
         btnOK.Text = LanguageResource.GetPhrase("OK", Nothing)
         btnCancel.Text = LanguageResource.GetPhrase("Cancel", Nothing)
 
-        TXTdomainName.Text = My.Settings.DomainName
+        If My.Settings.DomainName <> "" Then TXTdomainName.Text = My.Settings.DomainName
         TXTServerName.Text = My.Settings.DomainServer
         TXTUsername.Text = My.Settings.DomainUsername
 

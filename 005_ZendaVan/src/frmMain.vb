@@ -215,13 +215,13 @@ Public Class frmMain
 
             AdvTree_networkPCs.Nodes.Add(PCsNode)
 
-            'Close the form
-            frmPleaseWait.Close()
-            frmPleaseWait.Dispose()
-
         Catch ex As Exception
             clsUtils.LogToFile(ex.ToString, "C:\ZendaVanErrors.txt")
         End Try
+
+        'Close the form
+        frmPleaseWait.Close()
+        frmPleaseWait.Dispose()
 
 
     End Sub
@@ -414,7 +414,7 @@ Public Class frmMain
                 If networkNode IsNot Nothing Then
                     networkNode.Checked = False
                 Else
-                    AdvTree_InstallPCs.Nodes.Remove(networkNode)
+                    AdvTree_InstallPCs.Nodes.Remove(AdvTree_InstallPCs.FindNodeByText(lIndexes.Item(t).Text))
                 End If
             Next
 
@@ -529,7 +529,7 @@ Public Class frmMain
                 If networkNode IsNot Nothing Then
                     networkNode.Checked = False
                 Else
-                    AdvTree_InstallPCs.Nodes.Remove(networkNode)
+                    AdvTree_InstallPCs.Nodes.Remove(AdvTree_InstallPCs.FindNodeByText(lIndexes.Item(t).Text))
                 End If
             Next
 
