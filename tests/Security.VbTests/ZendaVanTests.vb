@@ -49,6 +49,16 @@ Public Class ZendaVanTests
     End Sub
 
     <Fact>
+    Public Sub Z2_OnShownTheNetworkGroupListsTheComputersNetServerEnumGives()
+        OpenMain()
+        ' The Windows API stand-in answers NetServerEnum from /etc/hosts, which always names localhost.
+        Dim network As Node = Tree("AdvTree_networkPCs").FindNodeByName("Network")
+        Assert.Contains("localhost", network.Nodes.Select(Function(n) n.Name))
+        Assert.All(network.Nodes, Sub(n) Assert.Equal("PC", n.TagString))
+        Assert.Empty(Application.OpenForms.OfType(Of ZendaVan.frmPleaseWait)())
+    End Sub
+
+    <Fact>
     Public Sub Z3_ManualAddPutsNamesAndAnAddressRangeTickedUnderManuallyAdded()
         OpenMain()
         Dim add As New ZendaVan.frmManualAdd
@@ -172,6 +182,8 @@ Public Class ZendaVanTests
         End If
         Dim project As Type = GetType(ZendaVan.frmMain).Assembly.GetType("ZendaVan.My.MyProject")
         Dim forms As Object = project.GetProperty("Forms", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
+        ' A fresh one: an earlier test's window on this thread may have been left for Dispose on another.
+        forms.GetType().GetProperty("frmMain").SetValue(forms, Nothing)
         main = CType(forms.GetType().GetProperty("frmMain").GetValue(forms), ZendaVan.frmMain)
         main.Show()
         Pump()
@@ -286,7 +298,8 @@ Public Class ZendaVanTests
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If main IsNot Nothing Then
+        ' xunit may call this on another thread than the test's, where the window can't be closed.
+        If main IsNot Nothing AndAlso Not main.InvokeRequired Then
             main.Close()
             main.Dispose()
             Pump()
