@@ -407,7 +407,7 @@ Public Class clsLanguageResources
 
             Dim pBuffer As New StringBuilder
             For i As Integer = 0 To pMasterPhraseList.Count - 1
-                pBuffer.AppendLine(pMasterPhraseList(i).GetPhrasesAsString)
+                pBuffer.Append(pMasterPhraseList(i).GetPhrasesAsString & vbCrLf)
             Next
             System.IO.File.WriteAllText(sLanguageFile, pBuffer.ToString)
 
