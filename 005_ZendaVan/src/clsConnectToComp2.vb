@@ -38,8 +38,13 @@ Public Class clsConnectToComp2
         Public lpProvider As String
     End Structure
 
-    Private Declare Auto Function WNetAddConnection2 Lib "mpr.dll" (ByRef lpNetResource As NETRESOURCE, ByVal lpPassword As String, ByVal lpUserName As String, ByVal dwFlags As Integer) As Integer
-    Private Declare Auto Function WNetCancelConnection2 Lib "mpr.dll" (ByVal lpName As String, ByVal dwFlags As Integer, ByVal fForce As Integer) As Integer
+    <DllImport("mpr.dll", CharSet:=CharSet.Auto)>
+    Private Shared Function WNetAddConnection2(ByRef lpNetResource As NETRESOURCE, ByVal lpPassword As String, ByVal lpUserName As String, ByVal dwFlags As Integer) As Integer
+    End Function
+
+    <DllImport("mpr.dll", CharSet:=CharSet.Auto)>
+    Private Shared Function WNetCancelConnection2(ByVal lpName As String, ByVal dwFlags As Integer, ByVal fForce As Integer) As Integer
+    End Function
 
     ''' <summary>
     ''' Connects the share pRemoteName (e.g. \\machine\c$) as pUsername, mapped to the drive pLocalName,

@@ -29,7 +29,7 @@ Public Class ZendaVanInstallTests
 
     <Fact>
     Public Sub Z6_InstallNowPutsThePackageOnEachComputer()
-        Dim rows = Install({"127.0.0.1", Unresolvable}, Package("TaltetraClientSetup.msi"), "127.0.0.1")
+        Dim rows = Install({"127.0.0.1", Unresolvable}, Package("TaltetraClientSetup.msi"), "127.0.0.1", "Administrator", "secret")
 
         Assert.Equal({"Pinging...", "PING Reply, OK", "Copying Installation Files ...", "Installing now ...", Success}, rows("127.0.0.1"))
         Assert.True(File.Exists("/127.0.0.1/c$/TaltetraClientSetup.msi"))
@@ -94,9 +94,10 @@ Public Class ZendaVanInstallTests
 
     ''' <summary>
     ''' Runs Install Now's queue on an install list of these computers, as frmMain's rows ("Ready" in the
-    ''' status column), and gives each row's status history (its tooltip) line by line.
+    ''' status column), and gives each row's status history (its tooltip) line by line. The credentials are
+    ''' those typed into frmGenericPassword, which may be left blank.
     ''' </summary>
-    Private Shared Function Install(computers As String(), msi As String, serverIP As String) As Dictionary(Of String, String())
+    Private Shared Function Install(computers As String(), msi As String, serverIP As String, Optional username As String = "", Optional password As String = "") As Dictionary(Of String, String())
         Using f As New Form, tree As New AdvTree, tip As New DevComponents.DotNetBar.SuperTooltip
             tree.Columns.Add(New ColumnHeader())
             tree.Columns.Add(New ColumnHeader())
@@ -108,7 +109,7 @@ Public Class ZendaVanInstallTests
             f.Controls.Add(tree)
             f.Show()
 
-            Dim queue As New clsInstallationQueue(tree, tip) With {.NetworkUsername = "Administrator", .NetworkPassword = "secret", .TaltetraServerIP = serverIP}
+            Dim queue As New clsInstallationQueue(tree, tip) With {.NetworkUsername = username, .NetworkPassword = password, .TaltetraServerIP = serverIP}
             For Each c In computers
                 queue.AddInstall(c, msi, "/qn")
             Next
