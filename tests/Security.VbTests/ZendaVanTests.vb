@@ -8,7 +8,6 @@ Imports DevComponents.AdvTree
 ''' default instance). Message boxes are noted and answered by a timer; the directory is stubs/ldap.
 ''' </summary>
 Public Class ZendaVanTests
-    Implements IDisposable
 
     Private ReadOnly messages As New List(Of String)
     Private answering As Timer
@@ -50,40 +49,44 @@ Public Class ZendaVanTests
 
     <Fact>
     Public Sub Z2_OnShownTheNetworkGroupListsTheComputersNetServerEnumGives()
-        OpenMain()
-        ' The Windows API stand-in answers NetServerEnum from /etc/hosts, which always names localhost.
-        Dim network As Node = Tree("AdvTree_networkPCs").FindNodeByName("Network")
-        Assert.Contains("localhost", network.Nodes.Select(Function(n) n.Name))
-        Assert.All(network.Nodes, Sub(n) Assert.Equal("PC", n.TagString))
-        Assert.Empty(Application.OpenForms.OfType(Of ZendaVan.frmPleaseWait)())
+        OnOwnThread(Sub()
+            OpenMain()
+            ' The Windows API stand-in answers NetServerEnum from /etc/hosts, which always names localhost.
+            Dim network As Node = Tree("AdvTree_networkPCs").FindNodeByName("Network")
+            Assert.Contains("localhost", network.Nodes.Select(Function(n) n.Name))
+            Assert.All(network.Nodes, Sub(n) Assert.Equal("PC", n.TagString))
+            Assert.Empty(Application.OpenForms.OfType(Of ZendaVan.frmPleaseWait)())
+        End Sub)
     End Sub
 
     <Fact>
     Public Sub Z3_ManualAddPutsNamesAndAnAddressRangeTickedUnderManuallyAdded()
-        OpenMain()
-        Dim add As New ZendaVan.frmManualAdd
-        add.Show()
-        Pump()
-        Find(add, "TXTComputerName").Text = "LAB-PC1,LAB-PC2"
-        Find(add, "txtIP1").Text = "10.0.0.254"
-        Find(add, "TXTIP2").Text = "10.0.1.2"
-        Click(add, "btnOK")
-        ' .255 and .0 are skipped where the range crosses into the next third octet.
-        Dim added = {"LAB-PC1", "LAB-PC2", "10.0.0.254", "10.0.1.1", "10.0.1.2"}
-        Dim group As Node = Tree("AdvTree_networkPCs").FindNodeByName("ManuallyAdded")
-        Assert.Equal(added, group.Nodes.Select(Function(n) n.Text))
-        Assert.All(group.Nodes, Sub(n) Assert.True(n.Checked))
-        Assert.Equal(added, Rows())
-        Assert.Equal("5 computers selected", Find(main, "LBLPCCount").Text)
+        OnOwnThread(Sub()
+            OpenMain()
+            Dim add As New ZendaVan.frmManualAdd
+            add.Show()
+            Pump()
+            Find(add, "TXTComputerName").Text = "LAB-PC1,LAB-PC2"
+            Find(add, "txtIP1").Text = "10.0.0.254"
+            Find(add, "TXTIP2").Text = "10.0.1.2"
+            Click(add, "btnOK")
+            ' .255 and .0 are skipped where the range crosses into the next third octet.
+            Dim added = {"LAB-PC1", "LAB-PC2", "10.0.0.254", "10.0.1.1", "10.0.1.2"}
+            Dim group As Node = Tree("AdvTree_networkPCs").FindNodeByName("ManuallyAdded")
+            Assert.Equal(added, group.Nodes.Select(Function(n) n.Text))
+            Assert.All(group.Nodes, Sub(n) Assert.True(n.Checked))
+            Assert.Equal(added, Rows())
+            Assert.Equal("5 computers selected", Find(main, "LBLPCCount").Text)
 
-        ' Nothing entered adds nothing; a name already in the tree is not added twice.
-        add = New ZendaVan.frmManualAdd
-        add.Show()
-        Pump()
-        Click(add, "btnOK")
-        main.AddComputersManually(New List(Of String) From {"LAB-PC2"})
-        Assert.Equal(added, group.Nodes.Select(Function(n) n.Text))
-        Assert.Equal(added, Rows())
+            ' Nothing entered adds nothing; a name already in the tree is not added twice.
+            add = New ZendaVan.frmManualAdd
+            add.Show()
+            Pump()
+            Click(add, "btnOK")
+            main.AddComputersManually(New List(Of String) From {"LAB-PC2"})
+            Assert.Equal(added, group.Nodes.Select(Function(n) n.Text))
+            Assert.Equal(added, Rows())
+        End Sub)
     End Sub
 
     <Fact>
@@ -91,22 +94,24 @@ Public Class ZendaVanTests
         Dim data As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
         Dim port As String = Slapd("start", data)
         Try
-            OpenMain()
-            Dim ad = OpenDirectoryForm(port, "Passw0rd")
-            Click(ad, "btnOK")
-            Dim watch = Stopwatch.StartNew()
-            While Not ad.IsDisposed AndAlso watch.ElapsedMilliseconds < 30000
+            OnOwnThread(Sub()
+                OpenMain()
+                Dim ad = OpenDirectoryForm(port, "Passw0rd")
+                Click(ad, "btnOK")
+                Dim watch = Stopwatch.StartNew()
+                While Not ad.IsDisposed AndAlso watch.ElapsedMilliseconds < 30000
+                    Pump()
+                End While
+                Assert.True(ad.IsDisposed, "the form closes when the enumeration is done")
+                Assert.Empty(messages)
+                Dim domain As Node = Tree("AdvTree_networkPCs").FindNodeByText("test.local")
+                Assert.Equal({"COMPUTERS/OFFICE-PC01", "LABS/LAB1/LAB1-PC01", "LABS/LAB1/LAB1-PC02", "LABS/LAB1/LAB1-PC03", "LABS/LIBRARY/LIB-PC01"},
+                             Leaves(domain, "").OrderBy(Function(s) s, StringComparer.Ordinal))
+                ' The computers tick into the install list like any other.
+                domain.Checked = True
                 Pump()
-            End While
-            Assert.True(ad.IsDisposed, "the form closes when the enumeration is done")
-            Assert.Empty(messages)
-            Dim domain As Node = Tree("AdvTree_networkPCs").FindNodeByText("test.local")
-            Assert.Equal({"COMPUTERS/OFFICE-PC01", "LABS/LAB1/LAB1-PC01", "LABS/LAB1/LAB1-PC02", "LABS/LAB1/LAB1-PC03", "LABS/LIBRARY/LIB-PC01"},
-                         Leaves(domain, "").OrderBy(Function(s) s, StringComparer.Ordinal))
-            ' The computers tick into the install list like any other.
-            domain.Checked = True
-            Pump()
-            Assert.Equal({"LAB1-PC01", "LAB1-PC02", "LAB1-PC03", "LIB-PC01", "OFFICE-PC01"}, Rows().OrderBy(Function(s) s, StringComparer.Ordinal))
+                Assert.Equal({"LAB1-PC01", "LAB1-PC02", "LAB1-PC03", "LIB-PC01", "OFFICE-PC01"}, Rows().OrderBy(Function(s) s, StringComparer.Ordinal))
+            End Sub)
         Finally
             Slapd("stop", data)
             Directory.Delete(data, True)
@@ -118,17 +123,19 @@ Public Class ZendaVanTests
         Dim data As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
         Dim port As String = Slapd("start", data)
         Try
-            OpenMain()
-            Dim ad = OpenDirectoryForm(port, "wrong")
-            Click(ad, "btnOK")
-            Find(ad, "TXTServerName").Text = "127.0.0.1:1"
-            Click(ad, "btnOK")
-            Const Unable As String = "Unable to connect to the directory, please check the settings you have entered" & vbCrLf & vbCrLf
-            Assert.Equal({Unable & "Invalid Credentials", Unable & "Connect Error"}, messages.Select(Function(m) m.Replace(vbLf, vbCrLf).Replace(vbCr & vbCrLf, vbCrLf)))
-            Assert.False(ad.IsDisposed)
-            Assert.True(Find(ad, "btnOK").Enabled)
-            Assert.Null(Tree("AdvTree_networkPCs").FindNodeByText("test.local"))
-            ad.Close()
+            OnOwnThread(Sub()
+                OpenMain()
+                Dim ad = OpenDirectoryForm(port, "wrong")
+                Click(ad, "btnOK")
+                Find(ad, "TXTServerName").Text = "127.0.0.1:1"
+                Click(ad, "btnOK")
+                Const Unable As String = "Unable to connect to the directory, please check the settings you have entered" & vbCrLf & vbCrLf
+                Assert.Equal({Unable & "Invalid Credentials", Unable & "Connect Error"}, messages.Select(Function(m) m.Replace(vbLf, vbCrLf).Replace(vbCr & vbCrLf, vbCrLf)))
+                Assert.False(ad.IsDisposed)
+                Assert.True(Find(ad, "btnOK").Enabled)
+                Assert.Null(Tree("AdvTree_networkPCs").FindNodeByText("test.local"))
+                ad.Close()
+            End Sub)
         Finally
             Slapd("stop", data)
             Directory.Delete(data, True)
@@ -137,38 +144,42 @@ Public Class ZendaVanTests
 
     <Fact>
     Public Sub Z5_TheInstallListFollowsTheTicksRemoveAndClear()
-        OpenMain()
-        main.AddComputersManually(New List(Of String) From {"A", "B", "C"})
-        Dim group As Node = Tree("AdvTree_networkPCs").FindNodeByName("ManuallyAdded")
-        Dim pc = Function(name As String) Tree("AdvTree_networkPCs").FindNodeByName(name)
-        pc("B").Checked = False
-        Assert.Equal({"A", "C"}, Rows())
-        ' Ticking the group brings its computers in once each.
-        group.Checked = True
-        Assert.Equal({"A", "C", "B"}, Rows())
-        Assert.Equal("3 computers selected", Find(main, "LBLPCCount").Text)
-        ' A double click removes the selected row by unticking its computer.
-        Dim install = Tree("AdvTree_InstallPCs")
-        Dim view = install.Controls.OfType(Of TreeView)().First()
-        Dim rowA = install.Nodes(0)
-        Mouse(view, "OnMouseDown", rowA)
-        Mouse(view, "OnMouseDoubleClick", rowA)
-        Assert.Equal({"C", "B"}, Rows())
-        Assert.False(pc("A").Checked)
-        Assert.False(group.Checked)
-        Click(main, "BTNClear")
-        Assert.Empty(Rows())
-        Assert.All(group.Nodes, Sub(n) Assert.False(n.Checked))
-        Assert.Equal("0 computers selected", Find(main, "LBLPCCount").Text)
+        OnOwnThread(Sub()
+            OpenMain()
+            main.AddComputersManually(New List(Of String) From {"A", "B", "C"})
+            Dim group As Node = Tree("AdvTree_networkPCs").FindNodeByName("ManuallyAdded")
+            Dim pc = Function(name As String) Tree("AdvTree_networkPCs").FindNodeByName(name)
+            pc("B").Checked = False
+            Assert.Equal({"A", "C"}, Rows())
+            ' Ticking the group brings its computers in once each.
+            group.Checked = True
+            Assert.Equal({"A", "C", "B"}, Rows())
+            Assert.Equal("3 computers selected", Find(main, "LBLPCCount").Text)
+            ' A double click removes the selected row by unticking its computer.
+            Dim install = Tree("AdvTree_InstallPCs")
+            Dim view = install.Controls.OfType(Of TreeView)().First()
+            Dim rowA = install.Nodes(0)
+            Mouse(view, "OnMouseDown", rowA)
+            Mouse(view, "OnMouseDoubleClick", rowA)
+            Assert.Equal({"C", "B"}, Rows())
+            Assert.False(pc("A").Checked)
+            Assert.False(group.Checked)
+            Click(main, "BTNClear")
+            Assert.Empty(Rows())
+            Assert.All(group.Nodes, Sub(n) Assert.False(n.Checked))
+            Assert.Equal("0 computers selected", Find(main, "LBLPCCount").Text)
+        End Sub)
     End Sub
 
     <Fact>
     Public Sub ClearAlsoDropsARowWithNoComputerInTheTreeBehindIt()
-        OpenMain()
-        main.AddComputersManually(New List(Of String) From {"A"})
-        Tree("AdvTree_InstallPCs").Nodes.Add(New Node With {.Text = "ORPHAN"})
-        Click(main, "BTNClear")
-        Assert.Empty(Rows())
+        OnOwnThread(Sub()
+            OpenMain()
+            main.AddComputersManually(New List(Of String) From {"A"})
+            Tree("AdvTree_InstallPCs").Nodes.Add(New Node With {.Text = "ORPHAN"})
+            Click(main, "BTNClear")
+            Assert.Empty(Rows())
+        End Sub)
     End Sub
 
     ' ---- helpers ----
@@ -182,8 +193,6 @@ Public Class ZendaVanTests
         End If
         Dim project As Type = GetType(ZendaVan.frmMain).Assembly.GetType("ZendaVan.My.MyProject")
         Dim forms As Object = project.GetProperty("Forms", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing)
-        ' A fresh one: an earlier test's window on this thread may have been left for Dispose on another.
-        forms.GetType().GetProperty("frmMain").SetValue(forms, Nothing)
         main = CType(forms.GetType().GetProperty("frmMain").GetValue(forms), ZendaVan.frmMain)
         main.Show()
         Pump()
@@ -297,13 +306,30 @@ Public Class ZendaVanTests
         If children <> IntPtr.Zero Then XFree(children)
     End Sub
 
-    Public Sub Dispose() Implements IDisposable.Dispose
-        ' xunit may call this on another thread than the test's, where the window can't be closed.
-        If main IsNot Nothing AndAlso Not main.InvokeRequired Then
-            main.Close()
-            main.Dispose()
-            Pump()
-        End If
-        If answering IsNot Nothing Then answering.Dispose()
+    ''' <summary>
+    ''' Runs a test's steps on a thread of their own that owns the windows they open and closes them at the
+    ''' end, so no window outlives its test or is touched from another thread.
+    ''' </summary>
+    Private Sub OnOwnThread(steps As Action)
+        Dim fault As Exception = Nothing
+        Dim t As New Threading.Thread(
+            Sub()
+                Try
+                    steps()
+                Catch ex As Exception
+                    fault = ex
+                Finally
+                    If main IsNot Nothing Then
+                        main.Close()
+                        main.Dispose()
+                    End If
+                    If answering IsNot Nothing Then answering.Dispose()
+                    Pump()
+                End Try
+            End Sub)
+        t.SetApartmentState(Threading.ApartmentState.STA)
+        t.Start()
+        t.Join()
+        If fault IsNot Nothing Then Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(fault).Throw()
     End Sub
 End Class
