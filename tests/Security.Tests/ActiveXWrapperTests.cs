@@ -12,6 +12,8 @@ using NRControlViewerLib;
 using Xunit;
 
 // V1, V2: the wrappers on the stand-in controls (stubs/ActiveX); the other end is a TCP echo on 127.0.0.1.
+// One collection with the other WinForms tests: two threads driving forms at once can hang Mono's WinForms.
+[Collection("WinForms")]
 public class ActiveXWrapperTests : IDisposable
 {
     private readonly string dir = Path.Combine(Path.GetTempPath(), "axtest-" + Guid.NewGuid().ToString("N"));

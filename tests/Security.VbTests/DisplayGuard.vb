@@ -1,0 +1,29 @@
+Imports System.Runtime.InteropServices
+Imports Xunit.Abstractions
+Imports Xunit.Sdk
+
+<Assembly: TestFramework("Security.VbTests.DisplayGuard", "Security.VbTests")>
+
+''' <summary>
+''' Holds one connection to the X display (xvfb-run) for the whole test run. Xvfb resets itself each time its
+''' last client leaves and refuses whoever connects meanwhile, so a WinForms test in this process or the other
+''' test process could fail to open the display. The first connection is retried until Xvfb takes it.
+''' </summary>
+Public Class DisplayGuard
+    Inherits XunitTestFramework
+
+    <DllImport("libX11.so.6")>
+    Private Shared Function XOpenDisplay(name As String) As IntPtr
+    End Function
+
+    Private Shared display As IntPtr
+
+    Public Sub New(sink As IMessageSink)
+        MyBase.New(sink)
+        For i = 1 To 100
+            If display <> IntPtr.Zero Then Exit For
+            display = XOpenDisplay(Nothing)
+            If display = IntPtr.Zero Then Threading.Thread.Sleep(100)
+        Next
+    End Sub
+End Class
