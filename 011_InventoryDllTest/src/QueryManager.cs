@@ -152,7 +152,8 @@ namespace InventoryDllTest
                     string strInput = queryResult.InputString;
 
                     // ToLower uses the current culture, so case folding can differ between
-                    // machines with different culture settings.
+                    // machines with different culture settings. A null value throws
+                    // NullReferenceException here.
                     string resultLower = strResult.ToLower();
                     string inputLower = strInput.ToLower();
 
