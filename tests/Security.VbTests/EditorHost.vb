@@ -41,6 +41,9 @@ Public Module EditorHost
                 .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
             psi.EnvironmentVariables(TestVariable) = test
             psi.EnvironmentVariables("MONO_IOMAP") = "all"
+            ' A home of its own: Mono's file dialog opens on the last folder it noted in ~/.mono, and one
+            ' that is gone makes it stop on a message box.
+            psi.EnvironmentVariables("HOME") = folder
             Using p As Process = Process.Start(psi)
                 Dim errors = p.StandardError.ReadToEndAsync()
                 Dim output As String = p.StandardOutput.ReadToEnd()
