@@ -23,9 +23,9 @@ Public Class clsRemoteinstall
         Dim tmpArr As String()
 
         fsrc = pFile
-        ' Only the part after the last backslash is kept. For example, "D:\Pkg\setup.msi" is
-        ' copied to \\machine\c$\setup.msi. A name with no backslash is used whole.
-        tmpArr = pFile.Split("\")
+        ' Only the part after the last backslash or slash is kept. For example, "D:\Pkg\setup.msi" is
+        ' copied to \\machine\c$\setup.msi. A name with neither is used whole.
+        tmpArr = pFile.Split("\"c, "/"c)
         pFile = tmpArr(tmpArr.Length - 1)
 
         Try
@@ -210,7 +210,7 @@ Public Class clsRemoteinstall
                     msiIsPath = True
                 Else
                     'If the MSI is not a UNC path then only its file name is kept and used with the PackageLocation
-                    Dim tmpMSI As String() = msi.Split("\")
+                    Dim tmpMSI As String() = msi.Split("\"c, "/"c)
                     msi = tmpMSI(tmpMSI.Length - 1)
                 End If
 

@@ -206,9 +206,11 @@ Public Class frmCollectFile
         Dim NumClientsTotal As Integer = m_FileSvr.NumClientsTotal
         Dim NumClientsDone As Integer = m_FileSvr.NumClientsDone
 
-        ' Maximum is set before Value so a new count is never set above the old maximum.
-        If Me.PBGet.Maximum <> NumClientsTotal Then Me.PBGet.Maximum = NumClientsTotal
-        If Me.PBGet.Value <> NumClientsDone Then
+        ' Maximum is set before Value so a new count is never set above the old maximum. A new maximum
+        ' rewrites the text too, as it may pull Value down to the new count itself.
+        Dim TotalChanged As Boolean = Me.PBGet.Maximum <> NumClientsTotal
+        If TotalChanged Then Me.PBGet.Maximum = NumClientsTotal
+        If TotalChanged OrElse Me.PBGet.Value <> NumClientsDone Then
             Me.PBGet.Value = NumClientsDone
             Me.PBGet.TextVisible = True
             Me.PBGet.Text = LanguageResources.GetPhrase("Received {0} of {1}", CStr(NumClientsDone), CStr(NumClientsTotal))

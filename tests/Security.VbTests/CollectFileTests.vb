@@ -63,6 +63,9 @@ Public Class CollectFileTests
         Assert.Equal("from the second user", File.ReadAllText(Path.Combine(collected, "b.txt")))
         Assert.True(Find(f, "BTNCollect").Enabled)
         Assert.Empty(messages)
+        ' Asked again with no agent: the bar and its text start again from nothing.
+        Click(f, "BTNCollect")
+        Assert.True(WaitFor(Function() Find(f, "PBGet").Text = "Reçu 0 sur 0"), Find(f, "PBGet").Text)
     End Sub
 
     <Fact>

@@ -71,8 +71,9 @@ Public Class ZendaVanInstallTests
         Install({"127.0.0.1"}, client, "")
         Assert.Equal(Success, Install({"127.0.0.1"}, client, "")("127.0.0.1").Last())
 
-        ' The same product under another package name gets no second try: the code is shown.
-        Dim other = folder & "\Package.msi"
+        ' The same product under another package name, picked with Browse (a path with slashes under Mono),
+        ' is copied by its file name and gets no second try: the code is shown.
+        Dim other = Path.Combine(folder, "Package.msi")
         File.Copy(Path.Combine(folder, "TaltetraClientSetup.msi"), Path.Combine(folder, "Package.msi"))
         Assert.Equal("Install Error: Please see <a href='http://www.softwarevendor.example/MsiErrorCodes.asp'>MSDN Error Codes</a> for Error code: 1603",
                      Install({"127.0.0.1"}, other, "")("127.0.0.1").Last())
