@@ -85,7 +85,7 @@ public class FileTransferTests : IDisposable
         Assert.Equal(File.ReadAllBytes(small), File.ReadAllBytes(inbox + "a.txt"));
         WaitFor(() => { lock (_status) return _status.Contains("report.doc\r\nrecv complete\r\n"); });
         Thread.Sleep(200);
-        Assert.Empty(_errors); // a sending client starts no receive thread to race the stream's close
+        Assert.Empty(_errors); // a sending client runs no receive thread, so it reports no error
     }
 
     [Fact]

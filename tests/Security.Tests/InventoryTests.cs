@@ -139,7 +139,7 @@ public class InventoryTests : IDisposable
         Assert.Equal("Intel Pro:PC1 | INTEL PRO:PC2", Search(EQueryType.QueryType_AVOIDSEQ, "tek"));
     }
 
-    [Fact] // no input searches as the empty text instead of throwing
+    [Fact] // no input searches as the empty text
     public void NullInputSearchesAsEmptyText()
     {
         LoadTwoPCs();

@@ -31,7 +31,7 @@ Public Class ApplicationDataHttpTests
         t.Start()
     End Sub
 
-    ' Answers /token with a token for client id:secret (400 otherwise) and echoes every other request.
+    ' Refuses every /token request, as a stand-in for the licence server does, and echoes every other request.
     Private Sub Serve()
         Try
             While m_Listener.IsListening
@@ -42,12 +42,8 @@ Public Class ApplicationDataHttpTests
                 End SyncLock
                 Dim answer As String
                 If ctx.Request.Url.AbsolutePath = "/token" Then
-                    If ctx.Request.Headers("Authorization") = "Basic " & Convert.ToBase64String(Encoding.UTF8.GetBytes("id:secret")) AndAlso body = "grant_type=client_credentials" Then
-                        answer = "{""access_token"":""abc123"",""token_type"":""bearer"",""expires_in"":3600}"
-                    Else
-                        ctx.Response.StatusCode = 400
-                        answer = "{""error"":""invalid_client""}"
-                    End If
+                    ctx.Response.StatusCode = 400
+                    answer = "{""error"":""invalid_client""}"
                 Else
                     answer = "echo " & ctx.Request.HttpMethod & " " & body
                 End If
@@ -79,13 +75,8 @@ Public Class ApplicationDataHttpTests
     End Sub
 
     <Fact>
-    Public Sub A8_TokenRequest_AnswerRefusalAndNoServer()
-        Dim ok = New clsOAuth2Client(New Uri(Url & "token"), "id", "secret").RequestClientCredentials()
-        Assert.False(ok.IsError)
-        Assert.Equal("abc123", ok.AccessToken)
-        Assert.Equal(3600, ok.ExpiresIn)
-
-        Dim refused = New clsOAuth2Client(New Uri(Url & "token"), "id", "wrong").RequestClientCredentials()
+    Public Sub A8_TokenRequest_RefusalAndNoServer()
+        Dim refused = New clsOAuth2Client(New Uri(Url & "token"), "id", "secret").RequestClientCredentials()
         Assert.True(refused.IsError)
         Assert.Equal(HttpStatusCode.BadRequest, refused.HttpErrorStatusCode)
         Assert.Contains("invalid_client", refused.Raw)

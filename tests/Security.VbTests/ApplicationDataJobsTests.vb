@@ -9,7 +9,7 @@ Imports DriveData = ApplicationDataDLL.clsUSBStickTracking.clsKnownUSBstick.Driv
 Public Class ApplicationDataJobsTests
 
     Private Shared Function TempFolder() As String
-        Dim folder = Path.Combine(Path.GetTempPath(), "i5-" & Guid.NewGuid().ToString("N"))
+        Dim folder = Path.Combine(Path.GetTempPath(), "applicationdata-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(folder)
         Return folder
     End Function

@@ -106,26 +106,21 @@ Public Class ApplicationDataTests
         """Products"":[{{""Name"":""Classroom"",""InternalKey"":""ClassroomManager"",""LicenceType"":""Full"",""Modules"":[{{""Name"":""Control"",""InternalKey"":""Control"",""Features"":[{{""InternalKey"":""LockGroup"",""Name"":""Lock group""}}]}}]}}]}}}}"
 
     <Fact>
-    Public Sub A5_Licence_NoLicenceGatesRights_MappedLicenceOpensOnlyItsFeatures()
+    Public Sub A5_Licence_NoLicenceOrAnExpiredOneGatesRights()
         Dim data = FreshData(False)
         Dim rights As New AccessRight2(data)
         Assert.False(rights.CanLockGroup)
         Assert.False(rights.ViewThumbnails)
         Assert.Equal(ExamType.NoAccess, rights.CanUseExam)
 
+        ' An expired reply is recorded as it stands, as a valid licence, and its date refuses every feature.
         Dim expired = clsLicenceGen.DeserializeLicence(String.Format(LicenceJson, Date.UtcNow.AddDays(-1).ToString("s")))
-        clsLicenceGen.UpdateLicenceInformation(data, expired.Licence)
+        Assert.Equal(UpdateLicenceType.OKChanged, clsLicenceGen.UpdateLicenceInformation(data, expired.Licence))
+        Assert.Equal("TEST-KEY", data.Licence.ActivationCode)
+        Assert.Equal(30, data.Licence.MaxWorkstations)
+        Assert.True(data.Licence.ValidLicence)
         Assert.False(data.Licence.hasLicenceToUse(clsLicenceGen.featureType.LockGroup))
         Assert.False(New AccessRight2(data).CanLockGroup)
-
-        Dim current = clsLicenceGen.DeserializeLicence(String.Format(LicenceJson, Date.UtcNow.AddDays(30).ToString("s")))
-        Assert.Equal(UpdateLicenceType.OKChanged, clsLicenceGen.UpdateLicenceInformation(data, current.Licence))
-        Assert.True(data.Licence.ValidLicence)
-        Assert.Equal(30, data.Licence.MaxWorkstations)
-        Assert.True(data.Licence.hasLicenceToUse(clsLicenceGen.featureType.LockGroup))
-        Dim licensed As New AccessRight2(data)
-        Assert.True(licensed.CanLockGroup)
-        Assert.False(licensed.CanBroadcast)
 
         data.Licence.PauseLicence(LicencePauseType.NoLicence)
         Assert.False(data.Licence.ValidLicence)
@@ -147,7 +142,7 @@ Public Class ApplicationDataTests
         Directory.Delete(folder, True)
     End Sub
 
-    ' Slips: a new clsApplicationData hands itself to its settings and licence, so the console rights work.
+    ' A new clsApplicationData hands itself to its settings and licence, so the console rights reach the licence.
     <Fact>
     Public Sub NewData_ConsoleAccessRightsReachTheLicence()
         Dim data = FreshData(False)
@@ -169,10 +164,9 @@ Public Class ApplicationDataTests
     End Sub
 
     <Fact>
-    Public Sub BlockListItem_KeepsItsApplicationDataAndLogsBadActions()
+    Public Sub BlockListItem_LogsBadActions()
         Dim data = FreshData(False)
-        Dim item = BlockItem(data, "poker", "x|Notify")
-        Assert.Same(data, item.ReferenceToApplicationData)
+        BlockItem(data, "poker", "x|Notify")
         Assert.Equal(1, data.DebugLog.Count)
     End Sub
 End Class

@@ -55,7 +55,7 @@ Public Class ClsUtilsWin32Tests
         End If
         Assert.Equal(active.OrderBy(Function(s) s), clsUtils.GetAllSessionIDs().OrderBy(Function(s) s))
 
-        ' With no session on the console this read 0xFFFFFFFF outside the Try and threw.
+        ' The session of this process, also when no session is on the console.
         Assert.Equal(mine, clsUtils.GetTSClientSessionID)
         Assert.Equal(SessionFact(mine, "USER"), clsUtils.GetTSClientUsername)
         Dim remote = SessionFact(mine, "REMOTE") = "1"

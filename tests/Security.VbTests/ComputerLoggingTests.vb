@@ -8,7 +8,7 @@ Imports LogV1 = ApplicationDataDLL.clsComputerLogging.clsComputerLogs.clsCompute
 Public Class ComputerLoggingTests
 
     Private Shared Function TempFolder() As String
-        Dim folder = Path.Combine(Path.GetTempPath(), "i5-" & Guid.NewGuid().ToString("N"))
+        Dim folder = Path.Combine(Path.GetTempPath(), "computerlogging-" & Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(folder)
         Return folder
     End Function
