@@ -163,15 +163,14 @@ Module Program
         reports.SaveCurrentScheduledReports() : reloaded.LoadCurrentScheduledReports()
         reloaded.ScheduledReports.ForEach(Sub(r) Console.WriteLine("report " & r.reportName & ": " & r.reportType.ToString & ", " & r.exportIntervalType.ToString & ", params " & String.Join(", ", r.reportParams)))
     End Sub
-    ' A16 SERVICE [start|stop|restart]: what the service control answers (Mono has no service manager).
+    ' A16 SERVICE [start|stop|restart...]: whether the service runs, then each action's answer and whether it runs after.
     Sub A16(a As String())
         Dim service As New clsApplicationData.clsServiceControl(a(1))
         Console.WriteLine("started: " & service.Started())
-        Try
-            If a.Length > 2 Then Console.WriteLine(a(2) & ": " & If(a(2) = "start", service.StartService(True), If(a(2) = "stop", service.StopService(True), service.RestartService())))
-        Catch ex As Exception
-            Console.WriteLine(a(2) & " threw " & ex.GetType.Name & ": " & ex.Message)
-        End Try
+        For Each action In a.Skip(2)
+            Console.WriteLine(action & ": " & If(action = "start", service.StartService(True), If(action = "stop", service.StopService(True), service.RestartService())))
+            Console.WriteLine("started: " & service.Started())
+        Next
     End Sub
     ' A17 DATE Hirji|Gregorian: the date converted into that calendar.
     Sub A17(a As String())
