@@ -177,11 +177,25 @@ Public Class ApplicationDataJobsTests
     End Sub
 
     <Fact>
-    Public Sub A16_ServiceControl_AServiceThatCannotBeReached()
-        ' No service manager answers under Mono (every ServiceController member throws NotImplementedException,
-        ' Close too, so StartService and StopService throw out of their Catch); Started reports the service down.
-        Dim service As New clsApplicationData.clsServiceControl("i5-no-such-service")
-        Assert.False(service.Started())
+    Public Sub A16_ServiceControl_StartRestartStopARegisteredService()
+        Dim table = Path.Combine(TempFolder(), "services")
+        File.WriteAllText(table, "sleeper" & vbTab & "sleep 60" & vbLf)
+        Environment.SetEnvironmentVariable("SERVICE_TABLE", table)
+        Try
+            Dim service As New clsApplicationData.clsServiceControl("sleeper")
+            Assert.False(service.Started())
+            Assert.True(service.StartService(True))
+            Assert.True(service.Started())
+            Assert.False(service.StartService(True))   ' already running
+            Assert.True(service.RestartService())
+            Assert.True(service.Started())
+            Assert.True(service.StopService(True))
+            Assert.False(service.Started())
+            Assert.True(service.StopService(True))     ' already stopped
+            Assert.False(New clsApplicationData.clsServiceControl("nosuchservice").Started())
+        Finally
+            Environment.SetEnvironmentVariable("SERVICE_TABLE", Nothing)
+        End Try
     End Sub
 
     <Fact>
