@@ -154,9 +154,14 @@ Public Class Form1
         End If
     End Sub
 
-    Private Sub Form1_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
-        ' Character 26 is what Ctrl+Z produces. The form sees it first because KeyPreview is on.
-        If Asc(e.KeyChar) = 26 Then UndoChange()
+    Private Sub Form1_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyDown
+        ' The form sees Ctrl+Z first because KeyPreview is on; handled, it doesn't open the grid's cell editor.
+        If e.KeyData = (Keys.Control Or Keys.Z) Then UndoChange() : e.Handled = True
+    End Sub
+
+    Private Sub Form1_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles Me.KeyUp
+        ' Mono's grid opens the cell editor on a letter key's release too, so the Z let go after Ctrl+Z is kept from it.
+        If e.KeyCode = Keys.Z Then e.Handled = True
     End Sub
 
     Private Sub Form1_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Resize

@@ -56,11 +56,17 @@ Public Class LanguageResourceEditorTests
         Edit(f, 0, 2, "Fermez")
         Edit(f, 0, 3, "Cierre")
         Assert.Equal("Close|Close|Fermez|Cierre|Schließen|Fechar|关闭", Table(f)(0))
+        ' Ctrl+Z as key events through Mono's SendKeys, which types into the window named active on the root
+        ' window (xvfb-run has no window manager to name it); the form sees them first (KeyPreview).
+        Dim d = XOpenDisplay(IntPtr.Zero)
+        XChangeProperty(d, XDefaultRootWindow(d), XInternAtom(d, "_NET_ACTIVE_WINDOW", False), New IntPtr(33), 32, 0, f.Handle, 1)
+        XCloseDisplay(d)
+        SendKeys.SendWait("^z")
+        ' Leaving the cell ends any edit the keys opened.
+        Grid(f).CurrentCell = Grid(f).Rows(1).Cells(2)
         Click(f, "Button2")
-        Assert.Equal("Close|Close|Fermez|Cerrar|Schließen|Fechar|关闭", Table(f)(0))
-        ' Ctrl+Z comes to the form first (KeyPreview) as character 26.
-        GetType(Control).GetMethod("OnKeyPress", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(f, {New KeyPressEventArgs(ChrW(26))})
-        Assert.Equal("Close|Close|Fermer|Cerrar|Schließen|Fechar|关闭", Table(f)(0))
+        Click(f, "Button1")
+        Assert.StartsWith("Close" & vbTab & "Close" & vbTab & "Fermer" & vbTab & "Cerrar" & vbTab, File.ReadAllText(Beside("LanguageResources.txt")))
     End Sub
 
     <Fact>
@@ -146,6 +152,12 @@ Public Class LanguageResourceEditorTests
                      File.ReadAllText(Beside("LanguageResources.txt")))
         Assert.Equal(before, Table(Open()))
     End Sub
+
+    Private Declare Function XOpenDisplay Lib "libX11.so.6" (name As IntPtr) As IntPtr
+    Private Declare Function XDefaultRootWindow Lib "libX11.so.6" (display As IntPtr) As IntPtr
+    Private Declare Function XInternAtom Lib "libX11.so.6" (display As IntPtr, name As String, onlyIfExists As Boolean) As IntPtr
+    Private Declare Function XChangeProperty Lib "libX11.so.6" (display As IntPtr, w As IntPtr, prop As IntPtr, type As IntPtr, format As Integer, mode As Integer, ByRef data As IntPtr, count As Integer) As Integer
+    Private Declare Function XCloseDisplay Lib "libX11.so.6" (display As IntPtr) As Integer
 
     Private Function Open() As LanguageResourceEditor.Form1
         If answering Is Nothing Then
