@@ -1,4 +1,3 @@
-Imports System.Runtime.InteropServices
 Imports Xunit.Abstractions
 Imports Xunit.Sdk
 
@@ -12,17 +11,13 @@ Imports Xunit.Sdk
 Public Class DisplayGuard
     Inherits XunitTestFramework
 
-    <DllImport("libX11.so.6")>
-    Private Shared Function XOpenDisplay(name As String) As IntPtr
-    End Function
-
     Private Shared display As IntPtr
 
     Public Sub New(sink As IMessageSink)
         MyBase.New(sink)
         For i = 1 To 100
             If display <> IntPtr.Zero Then Exit For
-            display = XOpenDisplay(Nothing)
+            display = XOpenDisplay(IntPtr.Zero)
             If display = IntPtr.Zero Then Threading.Thread.Sleep(100)
         Next
     End Sub

@@ -153,12 +153,6 @@ Public Class LanguageResourceEditorTests
         Assert.Equal(before, Table(Open()))
     End Sub
 
-    Private Declare Function XOpenDisplay Lib "libX11.so.6" (name As IntPtr) As IntPtr
-    Private Declare Function XDefaultRootWindow Lib "libX11.so.6" (display As IntPtr) As IntPtr
-    Private Declare Function XInternAtom Lib "libX11.so.6" (display As IntPtr, name As String, onlyIfExists As Boolean) As IntPtr
-    Private Declare Function XChangeProperty Lib "libX11.so.6" (display As IntPtr, w As IntPtr, prop As IntPtr, type As IntPtr, format As Integer, mode As Integer, ByRef data As IntPtr, count As Integer) As Integer
-    Private Declare Function XCloseDisplay Lib "libX11.so.6" (display As IntPtr) As Integer
-
     Private Function Open() As LanguageResourceEditor.Form1
         If answering Is Nothing Then
             answering = New Timer With {.Interval = 100}

@@ -273,13 +273,6 @@ Public Class ZendaVanTests
     End Function
 
     ' The names of the X windows on the display (Mono gives each form and control one, named by its text).
-    Private Declare Function XOpenDisplay Lib "libX11.so.6" (name As IntPtr) As IntPtr
-    Private Declare Function XDefaultRootWindow Lib "libX11.so.6" (display As IntPtr) As IntPtr
-    Private Declare Function XQueryTree Lib "libX11.so.6" (display As IntPtr, w As IntPtr, ByRef root As IntPtr, ByRef parent As IntPtr, ByRef children As IntPtr, ByRef count As Integer) As Integer
-    Private Declare Function XFetchName Lib "libX11.so.6" (display As IntPtr, w As IntPtr, ByRef name As IntPtr) As Integer
-    Private Declare Function XFree Lib "libX11.so.6" (data As IntPtr) As Integer
-    Private Declare Function XCloseDisplay Lib "libX11.so.6" (display As IntPtr) As Integer
-
     Private Shared Function WindowNames() As List(Of String)
         Dim names As New List(Of String)
         Dim display As IntPtr = XOpenDisplay(IntPtr.Zero)
