@@ -930,6 +930,7 @@ public class ExamTaker : UserControl
 				else
 				{
 					checkBox_answer1.Visible = false;
+					checkBox_answer1.Checked = false;
 				}
 				if (currentQuestion.PossibleAnswers.Count > 1)
 				{
@@ -938,6 +939,7 @@ public class ExamTaker : UserControl
 				else
 				{
 					checkBox_answer2.Visible = false;
+					checkBox_answer2.Checked = false;
 				}
 				if (currentQuestion.PossibleAnswers.Count > 2)
 				{
@@ -946,6 +948,7 @@ public class ExamTaker : UserControl
 				else
 				{
 					checkBox_answer3.Visible = false;
+					checkBox_answer3.Checked = false;
 				}
 				if (currentQuestion.PossibleAnswers.Count > 3)
 				{
@@ -954,6 +957,7 @@ public class ExamTaker : UserControl
 				else
 				{
 					checkBox_answer4.Visible = false;
+					checkBox_answer4.Checked = false;
 				}
 				if (currentQuestion.PossibleAnswers.Count > 4)
 				{
@@ -962,6 +966,7 @@ public class ExamTaker : UserControl
 				else
 				{
 					checkBox_answer5.Visible = false;
+					checkBox_answer5.Checked = false;
 				}
 				if (currentQuestion.PossibleAnswers.Count > 5)
 				{
@@ -970,6 +975,7 @@ public class ExamTaker : UserControl
 				else
 				{
 					checkBox_answer6.Visible = false;
+					checkBox_answer6.Checked = false;
 				}
 				foreach (KeyValuePair<char, Answer> item2 in currentQuestion.PossibleAnswers)
 				{

@@ -35,9 +35,9 @@ public class ExamTakerTests
         public readonly Exam Exam;
         public int Done, TimeUp, Messages;
 
-        public Host(int minutes = 0)
+        public Host(int minutes = 0, Exam exam = null)
         {
-            Exam = ThreeQuestions(minutes);
+            Exam = exam ?? ThreeQuestions(minutes);
             Taker.TheExam = Exam;
             Taker.Done += () => Done++;
             Taker.TimeUp += () => TimeUp++;
@@ -108,6 +108,28 @@ public class ExamTakerTests
         Assert.Equal(100f, h.Exam.Mark());
         Assert.Contains("<Selected>true</Selected>", h.Taker.SerializedStringNoQuestion);
         Assert.DoesNotContain("Primes?", h.Taker.SerializedStringNoQuestion);
+    }
+
+    [Fact]
+    public void ABoxHiddenByAShorterQuestionIsNotCounted()
+    {
+        var exam = new Exam { ExamType = EExamType.EXAMTYPE_PERQUESTION };
+        var four = new Question(@"{\rtf1\ansi Even?}", 0) { QuestionType = EQuestionType.TYPE_MULTIPLECHOICE_MANY };
+        foreach (var (key, text) in new[] { ('A', "1"), ('B', "3"), ('C', "5"), ('D', "8") }) four.PossibleAnswers.Add(key, new Answer(text, key == 'D'));
+        var two = new Question(@"{\rtf1\ansi Odd?}", 0) { QuestionType = EQuestionType.TYPE_MULTIPLECHOICE_MANY };
+        two.PossibleAnswers.Add('A', new Answer("1", true));
+        two.PossibleAnswers.Add('B', new Answer("2", false));
+        exam.AddQuestion(four);
+        exam.AddQuestion(two);
+        exam.ResetQuestionNumbers();
+        using var h = new Host(exam: exam);
+        h.C<CheckBox>("checkBox_answer4").Checked = true;
+        h.Click("button_next");
+        h.C<CheckBox>("checkBox_answer1").Checked = true;
+        h.Click("button_next");                       // one ticked of one correct: not refused
+
+        Assert.Equal(0, h.Messages);
+        Assert.Equal(1, h.Done);
     }
 
     [Fact]
