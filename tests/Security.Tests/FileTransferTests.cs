@@ -93,14 +93,14 @@ public class FileTransferTests : IDisposable
     {
         string source = WriteFile("notes.txt", 5000);
         Serve(FileDirection.SEND, source, null);
-        string inbox = Path.Combine(_dir, "got") + Path.DirectorySeparatorChar;
+        string inbox = Path.Combine(_dir, "got");        // no separator at the end
 
         var client = NewClient();
         client.RecvFolder = inbox;
         client.Connect();
 
         WaitFor(() => { lock (_status) return _status.Contains("notes.txt\r\nrecv complete\r\n"); });
-        Assert.Equal(File.ReadAllBytes(source), File.ReadAllBytes(inbox + "notes.txt"));
+        Assert.Equal(File.ReadAllBytes(source), File.ReadAllBytes(Path.Combine(inbox, "notes.txt")));
         WaitFor(() => _server.NumClientsDone == 1);
         Assert.Empty(_errors);
     }

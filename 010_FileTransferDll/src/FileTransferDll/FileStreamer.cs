@@ -222,7 +222,7 @@ namespace FileTransferDll
                     Directory.CreateDirectory(_strDirectory);
                 }
                 string strLocalFileName = Path.GetFileName(_strFileName);
-                _FileStream = new FileStream((_strDirectory + strLocalFileName), FileMode.Create, FileAccess.Write, FileShare.ReadWrite);
+                _FileStream = new FileStream(Path.Combine(_strDirectory, strLocalFileName), FileMode.Create, FileAccess.Write, FileShare.ReadWrite);
             }
             return finished;
         }
