@@ -135,9 +135,9 @@ namespace InventoryDllTest
         #region Match Exact
 
         /// <summary>
-        /// Exact match compares only the first value each computer reports for the property
-        /// (returnStrings[0]), so a second device of the same class on that computer is never
-        /// tested. Every matching computer goes into one shared entry.
+        /// Exact match compares each value a computer reports for the property and stops at that
+        /// computer's first hit, so each computer is listed once. Every matching computer goes
+        /// into one shared entry.
         /// </summary>
         private void _AddMatchExactQuery(QueryResult queryResult)
         {
@@ -146,9 +146,8 @@ namespace InventoryDllTest
             {
                 List<string> returnStrings = QueryInventory(inv, queryResult.Info, queryResult.MemberToSearch);
 
-                if (returnStrings.Count > 0)
+                foreach (string strResult in returnStrings)
                 {
-                    string strResult = returnStrings[0];
                     string strInput = queryResult.InputString;
 
                     // ToLower uses the current culture, so case folding can differ between
@@ -173,6 +172,7 @@ namespace InventoryDllTest
                         // searched with "intel" give one entry with PCNames {PC1, PC2} and
                         // ReturnedString "INTEL".
                         singleResult.ReturnedString = strResult;
+                        break;
                     }
                 }
             }
@@ -246,12 +246,6 @@ namespace InventoryDllTest
                             singleResult.PCNames.Add(inv.PCName);
                             singleResult.ReturnedString = response;
                             queryResult.SingleResults.Add(singleResult);
-
-                            // This break leaves the loop over this computer's values as soon as a
-                            // new entry is created. Any later values from the same computer are
-                            // not examined, while values that join an existing entry let the scan
-                            // go on.
-                            break;
                         }
                     }
                 }
@@ -278,7 +272,7 @@ namespace InventoryDllTest
 
                     // This is true for any value that differs from the input, so a computer that
                     // reports one matching and one differing value still appears, under the
-                    // differing value. Unlike sequence match, every value of every computer is
+                    // differing value. As in sequence match, every value of every computer is
                     // examined here.
                     if (responseLower != inputLower)
                     {
@@ -337,7 +331,7 @@ namespace InventoryDllTest
 
                     bool bContainsStr = responseLower.Contains(inputLower);
 
-                    // The mirror of sequence match without the early break: every value of each
+                    // The mirror of sequence match: every value of each
                     // computer that lacks the input text is grouped by its exact string.
                     if (!bContainsStr)
                     {

@@ -110,12 +110,12 @@ public class InventoryTests : IDisposable
         Assert.Empty(qm.QueryResultsList);
     }
 
-    [Fact] // the first value of each PC, case ignored, all PCs in one entry
-    public void MatchExactComparesEachPCsFirstValue()
+    [Fact] // every value of each PC, case ignored, all PCs in one entry
+    public void MatchExactComparesEveryValueOfEachPC()
     {
         LoadTwoPCs();
         Assert.Equal("INTEL PRO:PC1,PC2", Search(EQueryType.QueryType_MATCHEXACT, "intel pro"));
-        Assert.Equal("", Search(EQueryType.QueryType_MATCHEXACT, "Realtek"));
+        Assert.Equal("Realtek:PC1", Search(EQueryType.QueryType_MATCHEXACT, "Realtek"));
     }
 
     [Fact] // contained text, case ignored, one entry per exact value
@@ -123,6 +123,7 @@ public class InventoryTests : IDisposable
     {
         LoadTwoPCs();
         Assert.Equal("Intel Pro:PC1 | INTEL PRO:PC2", Search(EQueryType.QueryType_MATCHSEQ, "pro"));
+        Assert.Equal("Intel Pro:PC1 | Realtek:PC1 | INTEL PRO:PC2", Search(EQueryType.QueryType_MATCHSEQ, "e"));
     }
 
     [Fact] // every value that differs from the input
