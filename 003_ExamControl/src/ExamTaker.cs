@@ -57,7 +57,7 @@ public class ExamTaker : UserControl
 	}
 
 	/// <summary>
-	/// WM_SETREDRAW. BeginUpdate and EndUpdate pass the literal 11.
+	/// The window message BeginUpdate and EndUpdate send to stop and resume painting.
 	/// </summary>
 	private const int WM_SETREDRAW = 11;
 
@@ -1064,7 +1064,7 @@ public class ExamTaker : UserControl
 			// twice. Nothing is frozen before the handle exists or while the control is hidden.
 			if (!m_PaintFrozen && IsHandleCreated && Visible)
 			{
-				SendMessage(Handle, 11, 0, 0);
+				SendMessage(Handle, WM_SETREDRAW, 0, 0);
 				m_PaintFrozen = true;
 			}
 		}
@@ -1083,7 +1083,7 @@ public class ExamTaker : UserControl
 		{
 			if (m_PaintFrozen)
 			{
-				SendMessage(Handle, 11, 1, 0);
+				SendMessage(Handle, WM_SETREDRAW, 1, 0);
 				m_PaintFrozen = false;
 				// Redraw resumes without repainting what changed while frozen, so the whole tree
 				// is invalidated.
