@@ -159,8 +159,8 @@ namespace InventoryDllTest
                     if (resultLower == inputLower)
                     {
                         // There is at most one entry, and it is created on the first hit. If no
-                        // computer matches, nothing is added at line 144, but the QueryResult is
-                        // still appended with an empty SingleResults.
+                        // computer matches, no entry is added to SingleResults, but the QueryResult
+                        // is still appended with an empty SingleResults.
                         if (singleResult == null)
                         {
                             singleResult = new SingleQueryResult();
@@ -203,8 +203,8 @@ namespace InventoryDllTest
                     string responseLower = response.ToLower();
 
                     // An empty InputString is contained in every string, so a sequence match with
-                    // "" lists every value, and an avoid-sequence search with "" (line 284) lists
-                    // none.
+                    // "" lists every value, and an avoid-sequence search with ""
+                    // (_AddAvoidSequenceQuery) lists none.
                     bool bContainsStr = responseLower.Contains(inputLower);
 
                     if (bContainsStr)
