@@ -754,8 +754,7 @@ public class ExamTaker : UserControl
 			lblTimeRemainingTitle.Text = LanguageText.TimeRemaining_Phrase;
 			button_next.Text = LanguageText.Next_Phrase;
 			button_prev.Text = LanguageText.Previous_Phrase;
-			Question currentQuestion = _exam.GetCurrentQuestion();
-			lblNumberOfCorrectAnswers.Text = LanguageText.NumberOfCorrectAnswers_Phrase + " " + correctAnswerCount(currentQuestion);
+			lblNumberOfCorrectAnswers.Text = LanguageText.NumberOfCorrectAnswers_Phrase + " " + correctAnswerCount(_exam.GetCurrentQuestion());
 		}
 		catch (System.Exception ex)
 		{
@@ -921,8 +920,7 @@ public class ExamTaker : UserControl
 				// Only select questions show this label. Both navigation buttons hide it before
 				// moving.
 				lblNumberOfCorrectAnswers.Visible = true;
-				Question currentQuestion2 = _exam.GetCurrentQuestion();
-				lblNumberOfCorrectAnswers.Text = LanguageText.NumberOfCorrectAnswers_Phrase + " " + correctAnswerCount(currentQuestion2);
+				lblNumberOfCorrectAnswers.Text = LanguageText.NumberOfCorrectAnswers_Phrase + " " + correctAnswerCount(_exam.GetCurrentQuestion());
 				if (currentQuestion.PossibleAnswers.Count > 0)
 				{
 					checkBox_answer1.Visible = true;
