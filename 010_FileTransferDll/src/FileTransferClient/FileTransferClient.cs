@@ -215,9 +215,9 @@ namespace FileTransferClient
             try
             {
                 NetworkStream networkStream = _tcpClient.GetStream();
-                Thread thrRecv = new Thread(SendThread);
-                thrRecv.IsBackground = true;
-                thrRecv.Start(networkStream); // param for new thread process
+                Thread thrSend = new Thread(SendThread);
+                thrSend.IsBackground = true;
+                thrSend.Start(networkStream); // param for new thread process
             }
             catch (Exception ex)
             {
