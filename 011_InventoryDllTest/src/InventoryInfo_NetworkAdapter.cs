@@ -412,12 +412,12 @@ namespace InventoryDllTest
                                 //DefIPGateways
                                 try
                                 {
-                                    string[] _arrDMI = (string[])_mgmtoConfig["DefaultIPGateways"];
-                                        if (_arrDMI.GetLength(0) > 0)
+                                    string[] _arrGateways = (string[])_mgmtoConfig["DefaultIPGateways"];
+                                        if (_arrGateways.GetLength(0) > 0)
                                         {
                                             XmlElement _xmlgroupchild = XMLHelper.XmlCreateChildNodeWithAttribute(_xmlinventory, _xmlelem, "DefaultIPGateways","name","Default IP gateways");
                                             int _countGW = 1;
-                                            foreach (string _strVal in _arrDMI)
+                                            foreach (string _strVal in _arrGateways)
                                             {
                                                 XMLHelper.XmlCreateChildTextNode(_xmlinventory, _xmlgroupchild, "DefaultIPGateway_" + _countGW.ToString(), _strVal);
                                                 _countGW++;
