@@ -57,7 +57,7 @@ public class ExamTaker : UserControl
 	}
 
 	/// <summary>
-	/// WM_SETREDRAW. BeginUpdate and EndUpdate pass the literal 11.
+	/// The window message BeginUpdate and EndUpdate send to stop and resume painting.
 	/// </summary>
 	private const int WM_SETREDRAW = 11;
 
@@ -754,8 +754,7 @@ public class ExamTaker : UserControl
 			lblTimeRemainingTitle.Text = LanguageText.TimeRemaining_Phrase;
 			button_next.Text = LanguageText.Next_Phrase;
 			button_prev.Text = LanguageText.Previous_Phrase;
-			Question currentQuestion = _exam.GetCurrentQuestion();
-			lblNumberOfCorrectAnswers.Text = LanguageText.NumberOfCorrectAnswers_Phrase + " " + correctAnswerCount(currentQuestion);
+			lblNumberOfCorrectAnswers.Text = LanguageText.NumberOfCorrectAnswers_Phrase + " " + correctAnswerCount(_exam.GetCurrentQuestion());
 		}
 		catch (System.Exception ex)
 		{
@@ -921,8 +920,7 @@ public class ExamTaker : UserControl
 				// Only select questions show this label. Both navigation buttons hide it before
 				// moving.
 				lblNumberOfCorrectAnswers.Visible = true;
-				Question currentQuestion2 = _exam.GetCurrentQuestion();
-				lblNumberOfCorrectAnswers.Text = LanguageText.NumberOfCorrectAnswers_Phrase + " " + correctAnswerCount(currentQuestion2);
+				lblNumberOfCorrectAnswers.Text = LanguageText.NumberOfCorrectAnswers_Phrase + " " + correctAnswerCount(_exam.GetCurrentQuestion());
 				if (currentQuestion.PossibleAnswers.Count > 0)
 				{
 					checkBox_answer1.Visible = true;
@@ -1064,7 +1062,7 @@ public class ExamTaker : UserControl
 			// twice. Nothing is frozen before the handle exists or while the control is hidden.
 			if (!m_PaintFrozen && IsHandleCreated && Visible)
 			{
-				SendMessage(Handle, 11, 0, 0);
+				SendMessage(Handle, WM_SETREDRAW, 0, 0);
 				m_PaintFrozen = true;
 			}
 		}
@@ -1083,7 +1081,7 @@ public class ExamTaker : UserControl
 		{
 			if (m_PaintFrozen)
 			{
-				SendMessage(Handle, 11, 1, 0);
+				SendMessage(Handle, WM_SETREDRAW, 1, 0);
 				m_PaintFrozen = false;
 				// Redraw resumes without repainting what changed while frozen, so the whole tree
 				// is invalidated.
