@@ -16,7 +16,6 @@ class Program
         if (args.Length < 3) { Console.WriteLine("usage: serve PORT FOLDER|FILE [CLIENTS] | send PORT FILE | receive PORT FOLDER"); return 2; }
         int port = int.Parse(args[1]);
         string path = args[2];
-        string folder = path.TrimEnd('/', '\\') + Path.DirectorySeparatorChar;
         ExceptionHandlerDelegate onError = ex => Console.WriteLine("error: " + ex.Message);
 
         if (args[0] == "serve")
@@ -26,7 +25,7 @@ class Program
             server.SetExceptionHandlerDelegate(onError);
             server.TheStatusDelegate = Console.Write;
             if (File.Exists(path)) { server.Direction = FileDirection.SEND; server.FileName = path; }
-            else { server.Direction = FileDirection.RECV; server.FileName = ""; server.RecvFolder = folder; }
+            else { server.Direction = FileDirection.RECV; server.FileName = ""; server.RecvFolder = path; }
             server.Listen("TaltetraFileTransfer");
             int clients = args.Length > 3 ? int.Parse(args[3]) : 1;
             while (server.NumClientsDone < clients) Thread.Sleep(100);
@@ -42,7 +41,7 @@ class Program
         client.RemotePort = port;
         client.SetExceptionHandlerDelegate(onError);
         client.TheStatusDelegate = s => { Console.Write(s); if (!s.StartsWith("Successfully")) done.Set(); };
-        if (args[0] == "send") client.FileName = path; else client.RecvFolder = folder;
+        if (args[0] == "send") client.FileName = path; else client.RecvFolder = path;
         client.Connect();
         if (!client.IsConnected) return 1;
         if (args[0] == "send") client.Send();
