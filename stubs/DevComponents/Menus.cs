@@ -45,8 +45,7 @@ namespace DevComponents.DotNetBar
 			_menu.Items.Clear();
 			foreach (BaseItem sub in SubItems)
 			{
-				BaseItem item = sub;
-				_menu.Items.Add(new ToolStripMenuItem(item.Text, null, (s, e) => item.RaiseClick()));
+				_menu.Items.Add(new ToolStripMenuItem(sub.Text, null, (s, e) => sub.RaiseClick()));
 			}
 			_menu.Show(screenLocation);
 		}

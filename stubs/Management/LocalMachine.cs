@@ -299,8 +299,7 @@ namespace System.Management
             r["NumberOfProcesses"] = (uint)Dirs("/proc", "*").Count(d => Path.GetFileName(d).All(char.IsDigit));
             long? pidMax = Num("/proc/sys/kernel/pid_max");
             if (pidMax.HasValue) r["MaxNumberOfProcesses"] = (uint)pidMax.Value;
-            int users = LoggedOnUsers().Count;
-            r["NumberOfUsers"] = (uint)users;
+            r["NumberOfUsers"] = (uint)LoggedOnUsers().Count;
             CultureInfo ci = CultureInfo.CurrentCulture;
             if (!ci.Equals(CultureInfo.InvariantCulture))
             {
@@ -467,8 +466,7 @@ namespace System.Management
                 string name = Path.GetFileName(dev);
                 if (Num(dev + "/type") == 772) continue; // loopback
                 var r = new Row();
-                long? ifindex = Num(dev + "/ifindex");
-                uint index = (uint)(ifindex ?? rows.Count);
+                uint index = (uint)(Num(dev + "/ifindex") ?? rows.Count);
                 string mac = Read(dev + "/address");
                 mac = mac == null || mac == "00:00:00:00:00:00" ? null : mac.ToUpperInvariant();
                 string state = Read(dev + "/operstate");
