@@ -59,7 +59,7 @@ public class ExamTakerTests
                 foreach (Form f in Application.OpenForms.Cast<Form>().Where(f => f != Form).ToList()) { Messages++; f.Close(); }
             };
             closer.Start();
-            ((Button)C<Control>(button)).PerformClick();
+            C<Button>(button).PerformClick();
             closer.Stop();
             closer.Dispose();
             Pump();
