@@ -1,5 +1,5 @@
 /*
- * Stand-in for the Windows DLL entries that the project's jobs call (kernel32, psapi, wtsapi32,
+ * Stand-in for the Windows DLL entries that the project's jobs call (kernel32, wtsapi32,
  * netapi32, mpr, msi), for Mono on Linux. Built into libwin32stub.so and mapped with <dllmap> in
  * the calling assembly's .config. Each entry keeps the Windows contract (types, charset, layout,
  * error codes) and answers from this machine: sessions from systemd-logind (/run/systemd) and
