@@ -243,7 +243,7 @@ Partial Public Class clsApplicationData
                                                                 ' Field 4 is applied only when field 3 is "1";
                                                                 ' otherwise the abort list keeps its previous value.
                                                                 If l_ShutdownComputer_ShutdownImmediately = True Then
-                                                                    m_ShutdownComputer_AbortIfNamedAppsAreRunning = CStr(l_RunFileType(k))
+                                                                    m_ShutdownComputer_AbortIfNamedAppsAreRunning = l_RunFileType(k)
                                                                 End If
                                                                 Continue For
                                                             Case 5
@@ -269,7 +269,7 @@ Partial Public Class clsApplicationData
                                             If IsSettingEnabledNow(l_SecondsTilEnd, y.PerformActionAt, y.PerformActionUntil) = True Then
                                                 ' Script lines are stored separated by Chr(255) and
                                                 ' become CRLF-separated text here.
-                                                m_MimicScript.Add(New clsMimicScript(CStr(y.ActionParameters).Replace(Chr(255), vbCrLf), x.PolicyName))
+                                                m_MimicScript.Add(New clsMimicScript(y.ActionParameters.Replace(Chr(255), vbCrLf), x.PolicyName))
                                             End If
 
                                         Case PolicyActionType.Run_File
@@ -277,7 +277,7 @@ Partial Public Class clsApplicationData
                                                 ' Needs at least four fields; fewer throw and end
                                                 ' processing of the remaining policies.
                                                 l_RunFileType = y.ActionParameters.Split(l_SplitChar)
-                                                m_RunFileOrWebsite.Add(New clsActionRunFile(CStr(l_RunFileType(0)), CStr(l_RunFileType(1)), CStr(l_RunFileType(2)), CStr(l_RunFileType(3)), x.PolicyName))
+                                                m_RunFileOrWebsite.Add(New clsActionRunFile(l_RunFileType(0), l_RunFileType(1), l_RunFileType(2), l_RunFileType(3), x.PolicyName))
                                             End If
 
                                         Case PolicyActionType.Wake_On_Lan

@@ -79,12 +79,12 @@ Public Class clsRoomBooking
         Dim timeOut As Integer = CInt(dataItems(1))
 
         If CBool(dataItems(0)) Then 'we have the lock from the server 
-            SendDropInEvent(CInt(timeOut))
-            AddDropInEvent(CInt(timeOut))
+            SendDropInEvent(timeOut)
+            AddDropInEvent(timeOut)
         Else
             'server is telling me we don't have the lock
             Dim logOffTime As TimeSpan = Now.TimeOfDay.Add(New TimeSpan(0, 0, 0, 0, timeOut))
-            SendDropInDenied(CInt(timeOut))
+            SendDropInDenied(timeOut)
             ' Without the lock, the local log-off is queued for 10 seconds from now.
             AddDropInEvent(10000)
         End If
@@ -749,7 +749,7 @@ Public Class clsRoomBooking
                 m_endTime = TimeSpan.FromMilliseconds(CDbl(reservationArray(1)))
                 m_reservedDate = CDate(reservationArray(2))
                 m_timeOutLength = CInt(reservationArray(3))
-                m_passForBooking = CStr(reservationArray(4))
+                m_passForBooking = reservationArray(4)
                 m_reservedType = CType(CInt(reservationArray(5)), clsApplicationData.clsTaltetraSettings.clsRoomBookingSettings.AllowedBookingTypes)
                 m_email = reservationArray(6)
                 m_bookedBy = reservationArray(7)
