@@ -211,8 +211,7 @@ Partial Public Class clsApplicationData
 
                 <XmlIgnore()> Public Property FullAccess() As Boolean
                     Get
-                        Dim b As Boolean = mFullAccess
-                        Return b
+                        Return mFullAccess
                     End Get
                     Set(ByVal value As Boolean)
                         mFullAccess = value
@@ -220,8 +219,7 @@ Partial Public Class clsApplicationData
                 End Property
                 Public Property GroupsConsoleCanAccess() As List(Of clsApplicationData.clsTaltetraSettings.clsConsoleAccessRights.clsGroupsAccess)
                     Get
-                        Dim b As List(Of clsApplicationData.clsTaltetraSettings.clsConsoleAccessRights.clsGroupsAccess) = mGroupsConsoleCanAccess
-                        Return b
+                        Return mGroupsConsoleCanAccess
                     End Get
                     Set(ByVal value As List(Of clsApplicationData.clsTaltetraSettings.clsConsoleAccessRights.clsGroupsAccess))
                         mGroupsConsoleCanAccess = value
@@ -229,8 +227,7 @@ Partial Public Class clsApplicationData
                 End Property
                 Public Property PoliciesConsoleCanAccess() As List(Of clsApplicationData.clsTaltetraSettings.clsConsoleAccessRights.clsPolicyAccess)
                     Get
-                        Dim b As List(Of clsApplicationData.clsTaltetraSettings.clsConsoleAccessRights.clsPolicyAccess) = mPoliciesConsoleCanAccess
-                        Return b
+                        Return mPoliciesConsoleCanAccess
                     End Get
                     Set(ByVal value As List(Of clsApplicationData.clsTaltetraSettings.clsConsoleAccessRights.clsPolicyAccess))
                         mPoliciesConsoleCanAccess = value
@@ -239,8 +236,7 @@ Partial Public Class clsApplicationData
 
                 <XmlIgnore()> Public Property EntityName() As String
                     Get
-                        Dim b As String = mEntityName
-                        Return b
+                        Return mEntityName
                     End Get
                     Set(ByVal value As String)
                         mEntityName = value
@@ -248,8 +244,7 @@ Partial Public Class clsApplicationData
                 End Property
                 <XmlIgnore()> Public Property EntityType() As EntityType
                     Get
-                        Dim b As EntityType = mEntityType
-                        Return b
+                        Return mEntityType
                     End Get
                     Set(ByVal value As EntityType)
                         mEntityType = value

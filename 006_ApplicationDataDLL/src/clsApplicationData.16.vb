@@ -34,14 +34,12 @@ Partial Public Class clsApplicationData
         End Property
         Public ReadOnly Property GroupsMD5Hash As String
             Get
-                Dim Ret As String = m_GroupsMD5Hash
-                Return Ret
+                Return m_GroupsMD5Hash
             End Get
         End Property
         Public Property ChangesNeedSaving As Boolean
             Get
-                Dim Ret As Boolean = m_ChangesNeedSaving
-                Return Ret
+                Return m_ChangesNeedSaving
             End Get
             Set(value As Boolean)
                 m_ChangesNeedSaving = value

@@ -96,8 +96,7 @@ Partial Public Class clsApplicationData
                             ' Nothing sorts before any policy, and names compare
                             ' case-insensitively. If an exception is caught the function returns
                             ' 0, so the pair is treated as equal.
-                            Dim retval As Integer = String.Compare(x.PolicyName, y.PolicyName, True)
-                            Return retval
+                            Return String.Compare(x.PolicyName, y.PolicyName, True)
                         End If
                     End If
                 Catch ex As Exception
@@ -125,8 +124,7 @@ Partial Public Class clsApplicationData
                             ' This uses the same ordering as the policies: Nothing first, then
                             ' names compared case-insensitively, with 0 returned after any caught
                             ' exception.
-                            Dim retval As Integer = String.Compare(x.MemberName, y.MemberName, True)
-                            Return retval
+                            Return String.Compare(x.MemberName, y.MemberName, True)
                         End If
                     End If
                 Catch ex As Exception
@@ -162,8 +160,7 @@ Partial Public Class clsApplicationData
                         original = Nothing
 
                         '' Now put the low quality jpeg into the data stream
-                        Dim x As String = Convert.ToBase64String(destStream.GetBuffer())
-                        Return x
+                        Return Convert.ToBase64String(destStream.GetBuffer())
                     Catch ex As Exception
                         ' A missing file, unreadable image or failed encode all give an empty
                         ' string, never an exception.
@@ -178,8 +175,7 @@ Partial Public Class clsApplicationData
                 Try
                     ' The MemoryStream is left open because an Image made by FromStream needs its
                     ' stream for its whole lifetime. Empty or invalid Base64 gives Nothing.
-                    Dim original As Image = Image.FromStream(New MemoryStream(Convert.FromBase64String(p_ImageData)))
-                    Return original
+                    Return Image.FromStream(New MemoryStream(Convert.FromBase64String(p_ImageData)))
                 Catch ex As Exception
                     Return Nothing
                 End Try

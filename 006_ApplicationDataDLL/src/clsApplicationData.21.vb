@@ -349,9 +349,7 @@ Partial Public Class clsApplicationData
                         If y Is Nothing Then
                             Return 1
                         Else
-                            Dim retval As Integer
-                            retval = String.Compare(x.ItemName, y.ItemName, True)
-                            Return retval
+                            Return String.Compare(x.ItemName, y.ItemName, True)
                         End If
                     End If
                 Catch ex As Exception
@@ -500,9 +498,7 @@ Partial Public Class clsApplicationData
                         If y Is Nothing Then
                             Return 1
                         Else
-                            Dim retval As Integer
-                            retval = String.Compare(x.ItemName, y.ItemName, True)
-                            Return retval
+                            Return String.Compare(x.ItemName, y.ItemName, True)
                         End If
                     End If
                 Catch ex As Exception

@@ -36,8 +36,7 @@ Partial Public Class clsApplicationData
                         Else
                             ' ...and y is not null, compare the 
                             ' item names (not case sensitive).
-                            Dim retval As Integer = String.Compare(x.ItemName, y.ItemName, True)
-                            Return retval
+                            Return String.Compare(x.ItemName, y.ItemName, True)
                         End If
                     End If
 
@@ -653,8 +652,7 @@ Partial Public Class clsApplicationData
                         Else
 
                             'MIME type (not case sensitive)
-                            Dim retval As Integer = String.Compare(x.MimeType, y.MimeType, True)
-                            Return retval
+                            Return String.Compare(x.MimeType, y.MimeType, True)
 
                         End If
                     End If

@@ -398,8 +398,7 @@ Partial Public Class clsApplicationData
                     End Try
                 End Sub
                 Public Function GetAllowedItemAsString() As String
-                    Dim lreturnValue As String = clsXMLSerialise.Serialise(Me)
-                    Return lreturnValue
+                    Return clsXMLSerialise.Serialise(Me)
                 End Function
                 Public Sub SetRefToApplicationData(ByRef p_Ref As clsApplicationData)
 
@@ -794,8 +793,7 @@ Partial Public Class clsApplicationData
 
                 End Sub
                 Public Function GetBlockedItemAsString() As String
-                    Dim lreturnValue As String = clsXMLSerialise.Serialise(Me)
-                    Return lreturnValue
+                    Return clsXMLSerialise.Serialise(Me)
                 End Function
 
 

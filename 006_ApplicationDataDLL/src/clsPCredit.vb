@@ -391,8 +391,7 @@ Public Class clsPCredit
                         ' ...and y is not Nothing, compare the 
                         ' user names of the two users.
                         '
-                        Dim retval As Integer = String.Compare(x.Username, y.Username, True)
-                        Return retval
+                        Return String.Compare(x.Username, y.Username, True)
                     End If
                 End If
             Catch
@@ -1177,9 +1176,8 @@ Public Class clsPCredit
                         ' ...and y is not Nothing, compare the 
                         ' names of the two printers.
                         '
-                        Dim retval As Integer = String.Compare(x.PrinterName, y.PrinterName, True)
                         ' Names are compared ignoring case; Nothing entries sort first.
-                        Return retval
+                        Return String.Compare(x.PrinterName, y.PrinterName, True)
                     End If
                 End If
             Catch
