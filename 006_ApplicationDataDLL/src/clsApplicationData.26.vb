@@ -98,10 +98,10 @@ Partial Public Class clsApplicationData
                         'Just ignore this one, should not happen, just for safety
                         GoTo NextPolicy
                     End If
-                    ' With the console bypass flag set, policies with priority below 2 are
+                    ' With the console bypass flag set, policies with priority below High are
                     ' ignored.
                     If pIamConsoleAndCanBypassLowAndMediumGroupPolicies = True Then
-                        If m_AppliedAllowListPolicies.Item(I).PolicyPriority < 2 Then
+                        If m_AppliedAllowListPolicies.Item(I).PolicyPriority < GroupPriorityType.High Then
                             GoTo NextPolicy
                         End If
                     End If
@@ -273,10 +273,10 @@ NextPolicy:
                         'Just ignore this one, should not happen, just for safety
                         GoTo NextPolicy
                     End If
-                    ' With the console bypass flag set, policies with priority below 2 are
+                    ' With the console bypass flag set, policies with priority below High are
                     ' ignored.
                     If pIamConsoleAndCanBypassLowAndMediumGroupPolicies = True Then
-                        If m_AppliedBlockListPolicies.Item(I).PolicyPriority < 2 Then
+                        If m_AppliedBlockListPolicies.Item(I).PolicyPriority < GroupPriorityType.High Then
                             GoTo NextPolicy
                         End If
                     End If
@@ -626,10 +626,10 @@ NextPolicy:
                         'Just ignore this one, should not happen, just for safety
                         GoTo NextPolicy
                     End If
-                    ' With the console bypass flag set, policies with priority below 2 are
+                    ' With the console bypass flag set, policies with priority below High are
                     ' ignored.
                     If p_IamConsoleAndCanBypassLowAndMediumGroupPolicies = True Then
-                        If m_AppliedMimeListPolicies.Item(I).PolicyPriority < 2 Then
+                        If m_AppliedMimeListPolicies.Item(I).PolicyPriority < GroupPriorityType.High Then
                             GoTo NextPolicy
                         End If
                     End If

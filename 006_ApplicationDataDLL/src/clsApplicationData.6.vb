@@ -329,7 +329,7 @@ Partial Public Class clsApplicationData
                         newCar.CanRemoteMimicScript = oldcar.AllowedToSendMimicScripts
                         ' Any inventory value above zero grants the viewer. Zero or a negative
                         ' value denies it.
-                        newCar.CanAccessInventoryViewer = oldcar.AllowedToAccessInventory > 0
+                        newCar.CanAccessInventoryViewer = oldcar.AllowedToAccessInventory > AccessType.NoAccess
                         ' Any old log viewer right other than NoAccess, read-only or modify, turns
                         ' the event viewer on.
                         newCar.EventViewer = oldcar.AllowedToAccessLogViewer <> AccessType.NoAccess
