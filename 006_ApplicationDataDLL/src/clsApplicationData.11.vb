@@ -180,10 +180,7 @@ Partial Public Class clsApplicationData
                 ''' </summary>
                 <System.Xml.Serialization.XmlElement("A")> Public Property GroupName() As String
                     Get
-                        Dim tmp As String = m_GroupName
-
-
-                        Return (tmp)
+                        Return m_GroupName
                     End Get
                     Set(ByVal value As String)
                         m_GroupName = value

@@ -27,8 +27,7 @@ Partial Public Class clsApplicationData
                         ' Fields are read by position, so a new right must be appended at the end
                         ' of the getter and read under its own length check. That way shorter,
                         ' older lines still load.
-                        Dim s As String = value
-                        Dim lst() As String = s.Split(",".ToCharArray)
+                        Dim lst() As String = value.Split(",".ToCharArray)
                         ' Indexes 0 to 73 are always present. A line with fewer than 74 fields is
                         ' skipped entirely and leaves every right as it was.
                         Dim c As Int32 = 74 'increment as new access rights are added

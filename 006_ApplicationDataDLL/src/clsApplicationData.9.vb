@@ -78,9 +78,7 @@ Partial Public Class clsApplicationData
                 Else
                     If y Is Nothing Then : Return 1
                     Else
-                        Dim retval As Integer = _
-                                String.Compare(x.EntityName, y.EntityName, True)
-                        Return retval
+                        Return String.Compare(x.EntityName, y.EntityName, True)
                     End If
                 End If
             End Function
