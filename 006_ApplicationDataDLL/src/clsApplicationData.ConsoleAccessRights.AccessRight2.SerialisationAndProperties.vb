@@ -27,8 +27,7 @@ Partial Public Class clsApplicationData
                         ' Fields are read by position, so a new right must be appended at the end
                         ' of the getter and read under its own length check. That way shorter,
                         ' older lines still load.
-                        Dim s As String = value
-                        Dim lst() As String = s.Split(",".ToCharArray)
+                        Dim lst() As String = value.Split(",".ToCharArray)
                         ' Indexes 0 to 73 are always present. A line with fewer than 74 fields is
                         ' skipped entirely and leaves every right as it was.
                         Dim c As Int32 = 74 'increment as new access rights are added
@@ -211,8 +210,7 @@ Partial Public Class clsApplicationData
 
                 <XmlIgnore()> Public Property FullAccess() As Boolean
                     Get
-                        Dim b As Boolean = mFullAccess
-                        Return b
+                        Return mFullAccess
                     End Get
                     Set(ByVal value As Boolean)
                         mFullAccess = value
@@ -220,8 +218,7 @@ Partial Public Class clsApplicationData
                 End Property
                 Public Property GroupsConsoleCanAccess() As List(Of clsApplicationData.clsTaltetraSettings.clsConsoleAccessRights.clsGroupsAccess)
                     Get
-                        Dim b As List(Of clsApplicationData.clsTaltetraSettings.clsConsoleAccessRights.clsGroupsAccess) = mGroupsConsoleCanAccess
-                        Return b
+                        Return mGroupsConsoleCanAccess
                     End Get
                     Set(ByVal value As List(Of clsApplicationData.clsTaltetraSettings.clsConsoleAccessRights.clsGroupsAccess))
                         mGroupsConsoleCanAccess = value
@@ -229,8 +226,7 @@ Partial Public Class clsApplicationData
                 End Property
                 Public Property PoliciesConsoleCanAccess() As List(Of clsApplicationData.clsTaltetraSettings.clsConsoleAccessRights.clsPolicyAccess)
                     Get
-                        Dim b As List(Of clsApplicationData.clsTaltetraSettings.clsConsoleAccessRights.clsPolicyAccess) = mPoliciesConsoleCanAccess
-                        Return b
+                        Return mPoliciesConsoleCanAccess
                     End Get
                     Set(ByVal value As List(Of clsApplicationData.clsTaltetraSettings.clsConsoleAccessRights.clsPolicyAccess))
                         mPoliciesConsoleCanAccess = value
@@ -239,8 +235,7 @@ Partial Public Class clsApplicationData
 
                 <XmlIgnore()> Public Property EntityName() As String
                     Get
-                        Dim b As String = mEntityName
-                        Return b
+                        Return mEntityName
                     End Get
                     Set(ByVal value As String)
                         mEntityName = value
@@ -248,8 +243,7 @@ Partial Public Class clsApplicationData
                 End Property
                 <XmlIgnore()> Public Property EntityType() As EntityType
                     Get
-                        Dim b As EntityType = mEntityType
-                        Return b
+                        Return mEntityType
                     End Get
                     Set(ByVal value As EntityType)
                         mEntityType = value
