@@ -53,10 +53,10 @@ Public Class Form1
         Dim English As String = ""
         Dim EnglishExample As String = ""
         Dim French As String = ""
-        Dim Portuguese As String = ""
+        Dim Chinese As String = ""
         Dim Spanish As String = ""
         Dim German As String = ""
-        Dim Italian As String = ""
+        Dim Portuguese As String = ""
 
 
         Grid.EnableHeadersVisualStyles = True
@@ -100,7 +100,7 @@ Public Class Form1
         For Each line In lines
             If String.IsNullOrEmpty(line) Then Continue For
             Dim split() As String = line.Split(vbTab)
-            English = "" : EnglishExample = "" : French = "" : Spanish = "" : German = "" : Italian = "" : Portuguese = ""
+            English = "" : EnglishExample = "" : French = "" : Spanish = "" : German = "" : Portuguese = "" : Chinese = ""
             For x = 0 To split.Length - 1
                 Select Case x
                     Case 0 : English = split(0)
@@ -108,8 +108,8 @@ Public Class Form1
                     Case 2 : French = split(2)
                     Case 3 : Spanish = split(3)
                     Case 4 : German = split(4)
-                    Case 5 : Italian = split(5)
-                    Case 6 : Portuguese = split(6)
+                    Case 5 : Portuguese = split(5)
+                    Case 6 : Chinese = split(6)
                 End Select
             Next
             ' A line whose English phrase was already loaded is skipped, so only its first
@@ -126,7 +126,7 @@ Public Class Form1
             Dim words() As String = English.Split(CChar(" "))
             wordCount = wordCount + words.Length
 
-            Grid.Rows.Add(New Object() {English, EnglishExample, French, Spanish, German, Italian, Portuguese})
+            Grid.Rows.Add(New Object() {English, EnglishExample, French, Spanish, German, Portuguese, Chinese})
 
             addedPhrases.Add(English)
         Next
