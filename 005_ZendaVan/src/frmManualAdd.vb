@@ -42,14 +42,14 @@ Public Class frmManualAdd
                     Dim x, y As Long
                     Dim strIP As String
                     'Create IP range start and finish octets
-                    start = String.Format("{0:000}", CInt(CType(txtIP1.Value, String).Split("."c)(0)))
-                    start2 = String.Format("{0:000}", CInt(CType(txtIP1.Value, String).Split("."c)(1)))
-                    start3 = String.Format("{0:000}", CInt(CType(txtIP1.Value, String).Split("."c)(2)))
-                    start4 = String.Format("{0:000}", CInt(CType(txtIP1.Value, String).Split("."c)(3)))
-                    stop1 = String.Format("{0:000}", CInt(CType(TXTIP2.Value, String).Split("."c)(0)))
-                    stop2 = String.Format("{0:000}", CInt(CType(TXTIP2.Value, String).Split("."c)(1)))
-                    stop3 = String.Format("{0:000}", CInt(CType(TXTIP2.Value, String).Split("."c)(2)))
-                    stop4 = String.Format("{0:000}", CInt(CType(TXTIP2.Value, String).Split("."c)(3)))
+                    start = String.Format("{0:000}", CInt(txtIP1.Value.Split("."c)(0)))
+                    start2 = String.Format("{0:000}", CInt(txtIP1.Value.Split("."c)(1)))
+                    start3 = String.Format("{0:000}", CInt(txtIP1.Value.Split("."c)(2)))
+                    start4 = String.Format("{0:000}", CInt(txtIP1.Value.Split("."c)(3)))
+                    stop1 = String.Format("{0:000}", CInt(TXTIP2.Value.Split("."c)(0)))
+                    stop2 = String.Format("{0:000}", CInt(TXTIP2.Value.Split("."c)(1)))
+                    stop3 = String.Format("{0:000}", CInt(TXTIP2.Value.Split("."c)(2)))
+                    stop4 = String.Format("{0:000}", CInt(TXTIP2.Value.Split("."c)(3)))
                     'Turn IP ranges into a single number
                     start = start + start2 + start3 + start4
                     finale = stop1 + stop2 + stop3 + stop4

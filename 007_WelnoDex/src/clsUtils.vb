@@ -853,7 +853,7 @@ ByRef pCount As Integer) As Integer
             byteRet = System.Text.Encoding.UTF8.GetBytes(pString)
             memStream = New MemoryStream
             compress = New GZipStream(memStream, CompressionMode.Compress)
-            compress.Write(byteRet, 0, CInt(byteRet.Length))
+            compress.Write(byteRet, 0, byteRet.Length)
             compress.Close()
             Return System.Convert.ToBase64String(memStream.ToArray())
         Catch ex As Exception
@@ -1023,7 +1023,7 @@ ByRef pCount As Integer) As Integer
                 ' finished, Params(0) is still "" and that empty string is returned. Because the
                 ' thread is a background thread, it will not keep the process alive.
                 t1.Join(3000)
-                Return CStr(Params(0))
+                Return Params(0)
             Else
                 If File.Exists(pFilename) Then
                     Dim fileversioninfo As FileVersionInfo = FileVersionInfo.GetVersionInfo(pFilename)
