@@ -31,7 +31,7 @@ Public Class clsRemoteinstall
         Try
             ' Any connection left from an earlier call is dropped first so that the credentials
             ' given here are the ones used. The result of this disconnect is ignored.
-            Dim blah As Boolean = clsConnectToComp2.DisconnectFromComputer("\\" & strComputerName & "\c$")
+            clsConnectToComp2.DisconnectFromComputer("\\" & strComputerName & "\c$")
             resp = clsConnectToComp2.ConnectToComputer("", "\\" & strComputerName & "\c$", strUsername, strPassword)
             ' A connect result other than "OK" is passed back unchanged, and nothing is copied.
             If resp <> "OK" Then

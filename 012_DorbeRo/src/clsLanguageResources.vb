@@ -434,8 +434,7 @@ Public Class clsLanguageResources
             If y Is Nothing Then
                 Return 1
             Else
-                Dim retval As Integer = System.String.Compare(x.EnglishVersion, y.EnglishVersion, True)
-                Return retval
+                Return System.String.Compare(x.EnglishVersion, y.EnglishVersion, True)
             End If
         End If
     End Function
