@@ -21,7 +21,7 @@ Public Class frmCollectFile
     ''' <summary>
     ''' Set on load to the Documents path plus \TaltetraDownloads\ and today's date as yyyy-MM-dd.
     ''' </summary>
-    Dim m_DownloadsLocation As String = "" 'This will come back with a slash at the end
+    Dim m_DownloadsLocation As String = "" 'Set in Load, without a slash at the end
     Dim m_DownloadsLocationOther As String = ""
 
 #Region " Main functions "
