@@ -30,7 +30,8 @@ Public Class clsADaccess
             If pServer <> "" Then pServer = pServer & "/"
             sDomainDn = "LDAP://" & pServer & Join(arrDomainParts, ",")
             entSearchRoot = New DirectoryEntry(sDomainDn, pusername, ppassword)
-            Dim searcher As DirectorySearcher = New DirectorySearcher(entSearchRoot)
+            Using entSearchRoot
+            Using searcher As DirectorySearcher = New DirectorySearcher(entSearchRoot)
             searcher.Filter = "(objectCategory=computer)"
             searcher.SizeLimit = 0
             ' A nonzero PageSize makes the search paged, so results beyond one server page are
@@ -38,7 +39,8 @@ Public Class clsADaccess
             searcher.PageSize = 1000
             Dim name As String = ""
             Dim os As String = ""
-            For Each result As SearchResult In searcher.FindAll()
+            Using results As SearchResultCollection = searcher.FindAll()
+            For Each result As SearchResult In results
                 name = ""
                 os = ""
                 ' Name is the relative name, such as "CN=PC1", and this turns it into "PC1".
@@ -50,6 +52,9 @@ Public Class clsADaccess
                 ' operating system is empty when the attribute is absent.
                 Me.ADComputerList.Add(result.Path & Chr(0) & name & Chr(0) & os)
             Next
+            End Using
+            End Using
+            End Using
             Return "True"
         Catch ex As Exception
             Return ex.Message
@@ -73,15 +78,22 @@ Public Class clsADaccess
             If pServer <> "" Then pServer = pServer & "/"
             sDomainDn = "LDAP://" & pServer & Join(arrDomainParts, ",")
             entSearchRoot = New DirectoryEntry(sDomainDn, pusername, ppassword)
-            Dim searcher As DirectorySearcher = New DirectorySearcher(entSearchRoot)
+            Using entSearchRoot
+            Using searcher As DirectorySearcher = New DirectorySearcher(entSearchRoot)
             searcher.Filter = "(objectCategory=printQueue)"
             searcher.SizeLimit = 0
             searcher.PageSize = 1000
-            For Each result As SearchResult In searcher.FindAll()
+            Using results As SearchResultCollection = searcher.FindAll()
+            For Each result As SearchResult In results
                 ' A printer without PrinterName throws here. The method then returns the message,
                 ' and entries already added stay in the list.
-                Me.ADPrinterList.Add(result.GetDirectoryEntry.Properties("PrinterName")(0))
+                Using entry As DirectoryEntry = result.GetDirectoryEntry
+                Me.ADPrinterList.Add(entry.Properties("PrinterName")(0))
+                End Using
             Next
+            End Using
+            End Using
+            End Using
             Return "True"
         Catch ex As Exception
             Return ex.Message
@@ -105,7 +117,8 @@ Public Class clsADaccess
             If pServer <> "" Then pServer = pServer & "/"
             sDomainDn = "LDAP://" & pServer & Join(arrDomainParts, ",")
             entSearchRoot = New DirectoryEntry(sDomainDn, pusername, ppassword)
-            Dim searcher As DirectorySearcher = New DirectorySearcher(entSearchRoot)
+            Using entSearchRoot
+            Using searcher As DirectorySearcher = New DirectorySearcher(entSearchRoot)
             searcher.Filter = "(objectCategory=user)"
             searcher.SizeLimit = 0
             searcher.PageSize = 1000
@@ -114,7 +127,8 @@ Public Class clsADaccess
             Dim username As String
             Dim v As String
             Dim ouname() As String
-            For Each result As SearchResult In searcher.FindAll()
+            Using results As SearchResultCollection = searcher.FindAll()
+            For Each result As SearchResult In results
                 lastname = "" : firstname = "" : username = "" : v = ""
                 username = result.GetDirectoryEntry.Properties("samaccountname").Value
                 If result.Properties.Contains("SN") Then
@@ -135,6 +149,9 @@ Public Class clsADaccess
                 Next
                 Me.ADUserList.Add(username & "|" & firstname & " " & lastname & "|" & v)
             Next
+            End Using
+            End Using
+            End Using
             Return ADUserList.Count & " results"
         Catch ex As Exception
             Return ex.Message
