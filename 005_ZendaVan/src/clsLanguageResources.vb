@@ -110,10 +110,11 @@ Public Class clsLanguageResources
     Private mPhraseList As New List(Of clsPhrase)
     ''' <summary>
     ''' This index runs from character code 0 to 255. Each slot holds the first list position of
-    ''' phrases starting with that character, and 0 also means the slot is unset.
+    ''' phrases starting with that character in the last sorted list; a slot never set is 0, the top.
     ''' </summary>
     Private charLocations(255) As Integer
     Private changesNeedSaving As Boolean = False
+    Private loadFailed As Boolean = False
 
     Public Event ErrorOccurred(ByVal pEx As Exception)
 
@@ -275,13 +276,14 @@ Public Class clsLanguageResources
             'If multiple occurances, then replace them all
         Next
 
+        p_Phrase = Replace(p_Phrase, "<BR>", vbCrLf)
         Return p_Phrase
     End Function
 
     ''' <summary>
     ''' Fills p_PhraseList from LanguageResources.txt beside the executable, or from the embedded
     ''' copy when no such file exists. The list is cleared first, so each load replaces its
-    ''' contents.
+    ''' contents; when the file exists but cannot be read, the list is left as it was.
     ''' </summary>
     Public Sub LoadLanguageFile(ByVal p_PhraseList As List(Of clsPhrase))
         Dim t As Integer = Environment.TickCount
@@ -294,6 +296,7 @@ Public Class clsLanguageResources
         Dim line As String
         Dim newPhrase As clsPhrase
 
+        loadFailed = False
         Try
             'If the .res file exists in the program installtion path, load that. 
             'If not, then load the internal resource (compiled into exe) one
@@ -305,6 +308,9 @@ Public Class clsLanguageResources
                     tempPhraseList = Split(fileText, vbCrLf)
                     sr.Close()
                 Catch exp As Exception
+                    loadFailed = True
+                    RaiseEvent ErrorOccurred(exp)
+                    Exit Sub
                 End Try
             Else
                 'If it doesnt, use the compiled version
@@ -385,6 +391,7 @@ Public Class clsLanguageResources
             Dim currentCharCode As Char = Chr(0)
             Dim asciCharCode As Integer = -1
             Dim i As Integer
+            Dim indexed(255) As Boolean
 
             'This loop works, since the clsPhrase list has been sorted by English value
             For i = 0 To p_PhraseList.Count - 1
@@ -398,13 +405,13 @@ Public Class clsLanguageResources
                     'Ensure an entry is only added for a phrase just once. If another phrase starts with say "A", 
                     '   don't index it again
                     If currentCharCode <> previousCharCode Then
-                        ' Only an unset slot (0) is written. A character first found at position 0
-                        ' also leaves its slot at 0, which is where the search starts anyway.
+                        ' Only the first position of each character in this pass is written.
                         previousCharCode = currentCharCode
                         asciCharCode = Asc(currentCharCode)
 
-                        'Check if the charLocations array has not been populated
-                        If Me.charLocations(asciCharCode) = 0 Then
+                        'Check if this character has not been indexed yet in this pass
+                        If Not indexed(asciCharCode) Then
+                            indexed(asciCharCode) = True
                             'Save the index of the first char of phrase. This is used a the starting 
                             'point for the loop in GetPhrase when looking for a phrase
                             Me.charLocations(asciCharCode) = i
@@ -437,6 +444,10 @@ Public Class clsLanguageResources
             ' This reads the embedded copy if the file does not exist, so the first save writes
             ' out the full phrase set.
             LoadLanguageFile(refreshedPhraseList)
+            If loadFailed Then
+                changesNeedSaving = True
+                Exit Sub
+            End If
 
             Dim phraseFound As Boolean = False
 
