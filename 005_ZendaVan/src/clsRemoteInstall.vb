@@ -85,19 +85,21 @@ Public Class clsRemoteinstall
             wmi = GetObject("winmgmts:\\" & strcomputer & "\root\cimv2")
             files = wmi.ExecQuery("ASSOCIATORS OF {Win32_Directory.Name='C:\Payroll'} Where ResultClass = CIM_DataFile")
 
-            ' Only files whose Extension property equals "log" are moved. Each one is copied and
-            ' then deleted at its source.
+            ' Only files whose Extension property equals "log" are moved. Each one is copied and,
+            ' once the copy succeeds, deleted at its source.
             For Each file In files
                 If file.Extension = "log" Then
                     strFile = "D:\Operation Logs\" & file.FileName & "." & file.Extension
-                    file.Copy(strFile)
-                    file.Delete()
+                    If file.Copy(strFile) = 0 Then
+                        file.Delete()
+                    End If
                 End If
 
             Next
         Catch ex As Exception
-            ' Errors are logged and not rethrown, so this method always returns an empty string.
+            ' Errors are logged and not rethrown; the message is returned, so an empty string means success.
             clsUtils.LogToFile(ex.ToString, "C:\ZendaVanErrors.txt")
+            Return ex.Message
         End Try
 
         Return ""
@@ -137,7 +139,7 @@ Public Class clsRemoteinstall
             strDirectory = fsrc
             strDirectoryTo = fdest
 
-            objPath = New Management.ManagementPath("\\host1.example\root\cimv2:Win32_Directory.name=" & "'" & "c:\pcredit" & "'")
+            objPath = New Management.ManagementPath("\\" & machine & "\root\cimv2:Win32_Directory.name=" & "'" & strDirectory.Replace("\", "\\") & "'")
 
             objGet = New Management.ObjectGetOptions
             objWMIService = New Management.ManagementObject(cimv2, objPath, objGet)
@@ -154,7 +156,7 @@ Public Class clsRemoteinstall
                 Return "Directory copy was successfull!"
             End If
 
-            Return "Error {0} occured when copying " & objBaseInstance.Properties("ReturnValue").Value
+            Return String.Format("Error {0} occured when copying", objBaseInstance.Properties("ReturnValue").Value)
 
         Catch exp As Exception
             ' On any exception the details are logged and an empty string is returned.
@@ -266,12 +268,13 @@ Public Class clsRemoteinstall
 
                         Dim searcher As New Management.ManagementObjectSearcher(cimv2, query, opts)
                         For Each o As Management.ManagementObject In searcher.Get
-                            objBaseInstance = o.InvokeMethod("Uninstall", Nothing)
+                            o.InvokeMethod("Uninstall", Nothing)
                         Next
                         'should now have uninstalled Taltetra client
                         'Retry using above code
                         Continue While
                     Catch exp As Exception
+                        Throw
                     End Try
                 Else
                     ' Any other code, or a repeated 1603, leaves the loop with returnvalue holding
