@@ -119,7 +119,7 @@ Public Class frmAddActiveDirectory
     End Sub
 
     Private Sub TXTPassword_KeyUp(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles TXTPassword.KeyUp
-        If e.KeyCode = Keys.Enter Then
+        If e.KeyCode = Keys.Enter AndAlso btnOK.Enabled Then
             ' The handler ignores sender and e.
             btnOK_Click(Nothing, Nothing)
         End If
