@@ -34,7 +34,7 @@ Public Class frmChoosePackage
 
     Private Sub BTNBrowse_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BTNBrowse.Click
         Try
-            Dim dlg As New OpenFileDialog()
+            Using dlg As New OpenFileDialog()
             dlg.CheckFileExists = True
             dlg.CheckPathExists = True
             dlg.DereferenceLinks = True
@@ -44,6 +44,7 @@ Public Class frmChoosePackage
             If dlg.ShowDialog(Me) = DialogResult.OK Then
                 Me.TXTPackage.Text = dlg.FileName
             End If
+            End Using
         Catch ex As Exception
             ' Failures are only logged; the dialog stays open and the package path is left
             ' unchanged.
