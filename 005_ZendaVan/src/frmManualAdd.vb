@@ -25,14 +25,13 @@ Public Class frmManualAdd
                 If Me.TXTComputerName.Text.Contains(",") Then
                     Dim MultiHosts() As String = Me.TXTComputerName.Text.Split(","c)
                     For index As Integer = 0 To MultiHosts.Length - 1
-                        If Not String.IsNullOrEmpty(MultiHosts(index)) Then
-                            HostsTobeAdded.Add(MultiHosts(index))
+                        If Not String.IsNullOrEmpty(MultiHosts(index).Trim()) Then
+                            HostsTobeAdded.Add(MultiHosts(index).Trim())
                         End If
                     Next
                 Else
                     HostsTobeAdded.Add(Me.TXTComputerName.Text)
                 End If
-                Me.TXTComputerName.Clear()
             End If
 
             If txtIP1.Value <> "" Then
@@ -107,11 +106,12 @@ Public Class frmManualAdd
                 Catch ex As Exception
 
                     MessageBoxEx.Show(Me, LanguageResource.GetPhrase("The IP range you tried to enter threw an error, please review the range you have entered and try again"), "Taltetra - " & LanguageResource.GetPhrase("Add IP Range"), MessageBoxButtons.OK, MessageBoxIcon.Exclamation)
-                    ' Leaves the dialog open and adds nothing, not even the typed names.
+                    ' Leaves the dialog open and adds nothing; the typed names stay in their box.
                     Exit Sub
                 End Try
             End If
 addComputersManually:
+            Me.TXTComputerName.Clear()
             frmMain.AddComputersManually(HostsTobeAdded)
         Catch ex As Exception
             clsUtils.LogToFile(ex.ToString, "C:\ZendaVanErrors.txt")

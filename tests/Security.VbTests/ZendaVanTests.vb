@@ -86,6 +86,18 @@ Public Class ZendaVanTests
             main.AddComputersManually(New List(Of String) From {"LAB-PC2"})
             Assert.Equal(added, group.Nodes.Select(Function(n) n.Text))
             Assert.Equal(added, Rows())
+
+            ' A range with no end keeps the typed names in their box; names after ", " are added without the space.
+            add = New ZendaVan.frmManualAdd
+            add.Show()
+            Pump()
+            Find(add, "TXTComputerName").Text = "LAB-PC3, LAB-PC4"
+            Find(add, "txtIP1").Text = "10.0.0.1"
+            Click(add, "btnOK")
+            Assert.Equal("LAB-PC3, LAB-PC4", Find(add, "TXTComputerName").Text)
+            Find(add, "txtIP1").Text = ""
+            Click(add, "btnOK")
+            Assert.Equal(added.Concat({"LAB-PC3", "LAB-PC4"}), group.Nodes.Select(Function(n) n.Text))
         End Sub)
     End Sub
 
