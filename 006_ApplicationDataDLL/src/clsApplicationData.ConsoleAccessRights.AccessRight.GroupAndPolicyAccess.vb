@@ -538,11 +538,10 @@ Partial Public Class clsApplicationData
                             ' names of the groups.  
                             Dim retval As Integer = String.Compare(x.GroupName, y.GroupName, True)
 
-                            ' Only a result of exactly 1 is adjusted. When x would sort after
-                            ' y and x is the Entire Network group, it is moved ahead. When y
-                            ' is that group, 1 stays. Option Compare Text makes the = test
-                            ' ignore case.
-                            If retval = 1 Then
+                            ' When the names differ and one of them is the Entire Network
+                            ' group, that group is moved ahead. Option Compare Text makes
+                            ' the = test ignore case.
+                            If retval <> 0 Then
                                 If x.GroupName = "Entire Network" Then
                                     retval = -1
                                 ElseIf y.GroupName = "Entire Network" Then
@@ -582,13 +581,13 @@ Partial Public Class clsApplicationData
                             ' names of the policies.  
                             Dim retval As Integer = String.Compare(x.PolicyName, y.PolicyName, True)
 
-                            If retval = 1 Then
+                            If retval <> 0 Then
                                 ' 15 is the length of "<Entire Network", so any policy name
-                                ' starting with that text, in any case, is moved ahead the
-                                ' same way.
-                                If Left(x.PolicyName, 15) = "<Entire Network" Then
+                                ' starting with that text, in any case, is moved ahead of
+                                ' names without it.
+                                If Left(x.PolicyName, 15) = "<Entire Network" And Left(y.PolicyName, 15) <> "<Entire Network" Then
                                     retval = -1
-                                ElseIf Left(y.PolicyName, 15) = "<Entire Network" Then
+                                ElseIf Left(y.PolicyName, 15) = "<Entire Network" And Left(x.PolicyName, 15) <> "<Entire Network" Then
                                     retval = 1
                                 End If
                             End If

@@ -596,11 +596,11 @@ Partial Public Class clsApplicationData
                             If retcode <> 0 Then
                                 ' Any policy whose name begins with "<Entire Network" (the first
                                 ' 15 characters, compared case-insensitively) sorts before the
-                                ' rest. Left returns the whole string when it is shorter than 15
-                                ' characters.
-                                If Microsoft.VisualBasic.Left(x.PolicyName, 15) = "<Entire Network" Then
+                                ' names without it. Left returns the whole string when it is
+                                ' shorter than 15 characters.
+                                If Microsoft.VisualBasic.Left(x.PolicyName, 15) = "<Entire Network" And Microsoft.VisualBasic.Left(y.PolicyName, 15) <> "<Entire Network" Then
                                     retcode = -1
-                                ElseIf Microsoft.VisualBasic.Left(y.PolicyName, 15) = "<Entire Network" Then
+                                ElseIf Microsoft.VisualBasic.Left(y.PolicyName, 15) = "<Entire Network" And Microsoft.VisualBasic.Left(x.PolicyName, 15) <> "<Entire Network" Then
                                     retcode = 1
                                 End If
 
