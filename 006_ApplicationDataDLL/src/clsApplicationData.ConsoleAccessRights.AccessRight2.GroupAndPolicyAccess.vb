@@ -353,11 +353,10 @@ Partial Public Class clsApplicationData
 
                         'check to see if newgroupname already exists
                         For i As Integer = 0 To mGroupsConsoleCanAccess.Count - 1
-                            ' String.Compare without the ignore-case argument is case-sensitive,
-                            ' unlike the other lookups in this class. Only an exact spelling
-                            ' counts as already existing. Renaming a group to its own name returns
-                            ' False.
-                            If String.Compare(mGroupsConsoleCanAccess(i).GroupName, pNewGroupName) = 0 Then
+                            ' Matched without regard to case, like the other lookups in this
+                            ' class. The group being renamed may change only the case of its own
+                            ' name. Renaming a group to its exact own name returns False.
+                            If String.Compare(mGroupsConsoleCanAccess(i).GroupName, pNewGroupName, True) = 0 AndAlso (String.Compare(mGroupsConsoleCanAccess(i).GroupName, pOldGroupName) <> 0 OrElse String.Compare(mGroupsConsoleCanAccess(i).GroupName, pNewGroupName) = 0) Then
                                 Return False
                             End If
                         Next
@@ -494,10 +493,10 @@ Partial Public Class clsApplicationData
 
                         'check to see if newpolicyname already exists
                         For i As Integer = 0 To mPoliciesConsoleCanAccess.Count - 1
-                            ' Same rules as for groups: an exact, case-sensitive match. An
-                            ' existing new name returns False, and a missing old name still
-                            ' returns True.
-                            If String.Compare(mPoliciesConsoleCanAccess(i).PolicyName, pNewPolicyName) = 0 Then
+                            ' Same rules as for groups: matched without regard to case, except
+                            ' that a policy may change only the case of its own name. An existing
+                            ' new name returns False, and a missing old name still returns True.
+                            If String.Compare(mPoliciesConsoleCanAccess(i).PolicyName, pNewPolicyName, True) = 0 AndAlso (String.Compare(mPoliciesConsoleCanAccess(i).PolicyName, pOldPolicyName) <> 0 OrElse String.Compare(mPoliciesConsoleCanAccess(i).PolicyName, pNewPolicyName) = 0) Then
                                 Return False
                             End If
                         Next
