@@ -188,6 +188,7 @@ Partial Public Class clsApplicationData
                         Me.CanRemoteMimicScript = False
                         Me.CanAccessInventoryViewer = False
                         Me.EventViewer = False
+                        Me.EventAllowedToClear = False
 
 
                         Me.CanAdminYouID = False
@@ -606,6 +607,7 @@ Partial Public Class clsApplicationData
                     outPasswordRequired = False
                     Return AnswerType.Yes '"Yes"  They can close the client
                 ElseIf UserOnExemptionList(p_Username) Then
+                    outUserIsExempt = True
                     'yes they can close it - E = N
                     outPasswordRequired = False
                     Return AnswerType.Yes
