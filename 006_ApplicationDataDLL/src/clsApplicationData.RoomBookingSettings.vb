@@ -30,9 +30,9 @@ Partial Public Class clsApplicationData
             ''' AuthorisedUsers, or this throws.
             ''' </summary>
             Public Function GetUserLevel(ByVal username As String) As UserTypes
-                ' List.Contains uses the default string equality, which is ordinal and
-                ' case-sensitive. Option Compare Text does not apply to it.
-                If m_BannedSettings.AuthorisedUsers.Contains(username) Then
+                ' The banned check ignores case. List.Contains uses the default string equality,
+                ' which is ordinal and case-sensitive. Option Compare Text does not apply to it.
+                If m_BannedSettings.AuthorisedUsers.Exists(Function(u) String.Equals(u, username, StringComparison.OrdinalIgnoreCase)) Then
                     Return UserTypes.Banned
                 Else
                     If m_TutorSettings.AuthorisedUsers.Contains(username) Then
@@ -56,11 +56,11 @@ Partial Public Class clsApplicationData
                 l_allowedBookingTypes.Add(AllowedBookingTypes.Single_PC)
 
                 ' Positional arguments are: user type, 1 concurrent PC booking, earliest offset
-                ' 900000, no repeat booking, max period 60, min period 300000, Single_PC only,
+                ' 900000, no repeat booking, max period 3600000, min period 300000, Single_PC only,
                 ' reservation timeout 600000, advance period 1, password protection allowed,
                 ' session timeout 10. No group exclusion list is passed, so GroupExclusions is
                 ' Nothing.
-                Return New UserSettings(UserTypes.User, 1, 900000, False, 60, 300000, l_allowedBookingTypes, 600000, 1, True, 10)
+                Return New UserSettings(UserTypes.User, 1, 900000, False, 3600000, 300000, l_allowedBookingTypes, 600000, 1, True, 10)
             End Function
 
             Private Function DefaultTutorSettings() As UserSettings
@@ -480,8 +480,8 @@ Partial Public Class clsApplicationData
 
 
                 ''' <summary>
-                ''' Skips names already present, using the same case-sensitive comparison as
-                ''' GetUserLevel, so "Bob" and "bob" are both kept.
+                ''' Skips names already present, using the default case-sensitive comparison,
+                ''' so "Bob" and "bob" are both kept.
                 ''' </summary>
                 Public Sub AddAuthorisedUser(ByVal value As String)
                     If Not m_authorisedUsers.Contains(value) Then
