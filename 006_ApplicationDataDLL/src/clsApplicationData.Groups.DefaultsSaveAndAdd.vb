@@ -522,9 +522,9 @@ Partial Public Class clsApplicationData
                     val = String.Compare(x.GroupNameAndType.GroupName, y.GroupNameAndType.GroupName, True)
 
 
-                    ' Only a positive result is adjusted, so "Entire Network" moves ahead of any
-                    ' name that would otherwise sort after it. Null groups sort before all others.
-                    If val = 1 Then
+                    ' Any unequal result is adjusted, so "Entire Network" sorts ahead of every
+                    ' other name. Null groups sort before all others.
+                    If val <> 0 Then
                         If x.GroupNameAndType.GroupName = "Entire Network" Then
                             val = -1
                         ElseIf y.GroupNameAndType.GroupName = "Entire Network" Then
