@@ -414,16 +414,24 @@ Partial Public Class clsApplicationData
                     ' "100" & Chr(2) & "10" & Chr(2) & "5" & Chr(2) & "200".
                     Dim sSplit As String() = pData.Split(Chr(2))
                     ' Each part is converted to Integer implicitly. A missing or non-numeric part
-                    ' throws, and the exception is swallowed; fields already set stay changed and
-                    ' True is still returned.
-                    m_pCreditDefaultCredits = sSplit(0)
-                    m_pCreditRechargeAmount = sSplit(1)
-                    m_pCreditRechargeOn = sSplit(2)
-                    m_pCreditRechargeToMaximum = sSplit(3)
+                    ' throws before any field is set, and False is returned.
+                    Dim iDefaultCredits As Integer = sSplit(0)
+                    Dim iRechargeAmount As Integer = sSplit(1)
+                    Dim iRechargeOn As Integer = sSplit(2)
+                    Dim iRechargeToMaximum As Integer = sSplit(3)
+                    m_pCreditDefaultCredits = iDefaultCredits
+                    m_pCreditRechargeAmount = iRechargeAmount
+                    m_pCreditRechargeOn = iRechargeOn
+                    m_pCreditRechargeToMaximum = iRechargeToMaximum
                     If m_ReferenceToApplicationData Is Nothing Then Exit Try
                     m_ReferenceToApplicationData.m_Groups.ChangesNeedSaving = True
                 Catch exx As Exception
+                    Try
+                        If m_ReferenceToApplicationData Is Nothing = False Then m_ReferenceToApplicationData.m_DebugLog.AddDebugLog(exx, "")
+                    Catch ex As Exception
 
+                    End Try
+                    Return False
                 End Try
                 Return True
             End Function
@@ -461,7 +469,7 @@ Partial Public Class clsApplicationData
                             ' Underscores in the operating system name are compared as spaces.
                             Case FilterType.Operating_System : sNameToCompare.Add(pOperatingSystem.Replace("_", " "))
                             Case FilterType.Username : sNameToCompare.Add(pUserName)
-                            Case FilterType.Host_Name : sNameToCompare.Add(pComputerName)
+                            Case FilterType.Host_Name : sNameToCompare.Add(p_HostName)
                             Case FilterType.Windows_Session_ID : sNameToCompare.Add(p_WindowsSessionID)
                             Case FilterType.Domain_Name : sNameToCompare.Add(p_DomainName)
                         End Select
