@@ -29,7 +29,7 @@ Partial Public Class clsApplicationData
                         If xMember Is Nothing Then Continue For
 
                         'is this an exception?
-                        If xMember.MemberName.Substring(0, 1) = "!" Then
+                        If Not String.IsNullOrEmpty(xMember.MemberName) AndAlso xMember.MemberName.Substring(0, 1) = "!" Then
                             xExemptGroup = xMember.MemberName.Substring(1, xMember.MemberName.Length - 1)
 
                             'ok Group name
@@ -53,7 +53,7 @@ Partial Public Class clsApplicationData
 
                                 Case FilterType.IP_Address
                                     'get the current computers IP's
-                                    xList = New List(Of String)(pIPAddress.ToArray)
+                                    If pIPAddress IsNot Nothing Then xList = New List(Of String)(pIPAddress.ToArray)
 
                                 Case FilterType.MAC_Address
                                     'get the current computers MAC addresses
@@ -80,10 +80,9 @@ Partial Public Class clsApplicationData
                             ' made above, so that member can never match.
                             If xList IsNot Nothing Then
                                 For Each xEntry As String In xList
-                                    ' Empty entries are skipped so a blank value can never
-                                    ' match. A Nothing entry throws instead, and the check
-                                    ' returns False.
-                                    If xEntry.Length > 0 Then
+                                    ' Empty or Nothing entries are skipped so a blank value
+                                    ' can never match.
+                                    If Not String.IsNullOrEmpty(xEntry) Then
                                         'compare
                                         Select Case xMember.CompareType
                                             Case CompareType.CompareEquals
@@ -117,6 +116,11 @@ Partial Public Class clsApplicationData
                     Next
 
                 Catch ex As Exception
+                    Try
+                        If m_ReferenceToApplicationData IsNot Nothing Then m_ReferenceToApplicationData.m_DebugLog.AddDebugLog(ex, "")
+                    Catch exx As Exception
+
+                    End Try
                     Return False
                 End Try
 
@@ -743,9 +747,10 @@ Partial Public Class clsApplicationData
                 Try
                     'store the image
 
-                    m_GroupBackgroundImage = LoadImageFromDiskIntoString(p_FileLocation)
+                    Dim xImageData As String = LoadImageFromDiskIntoString(p_FileLocation)
                     'the above method returns length of 0 if problem with image so...
-                    If m_GroupBackgroundImage.Length > 0 Then
+                    If xImageData IsNot Nothing AndAlso xImageData.Length > 0 Then
+                        m_GroupBackgroundImage = xImageData
                         'flag changes
                         m_ReferenceToApplicationData.Groups.ChangesNeedSaving = True
                         Return True

@@ -451,10 +451,9 @@ Partial Public Class clsApplicationData
                     For I As Integer = 0 To m_GroupMembers.Count - 1
                         iExclude = False
                         If (m_GroupMembers(I) Is Nothing) Then Continue For
-                        ' Members whose name starts with "!" are never used as a match here. An
-                        ' empty MemberName throws at this point, and the value reached so far is
-                        ' returned.
-                        If m_GroupMembers(I).MemberName.Substring(0, 1) = "!" Then Continue For
+                        ' Members whose name starts with "!", or whose name is empty, are never
+                        ' used as a match here.
+                        If String.IsNullOrEmpty(m_GroupMembers(I).MemberName) OrElse m_GroupMembers(I).MemberName.Substring(0, 1) = "!" Then Continue For
                         sNameToCompare = Nothing
                         sNameToCompare = New List(Of String)
                         Select Case m_GroupMembers(I).MemberFilterType
@@ -464,7 +463,7 @@ Partial Public Class clsApplicationData
                             Case FilterType.Taltetra_Version : sNameToCompare.Add(pTaltetraVersion)
                             ' For IP_Address the list is copied; for AD_Group and MAC_Address the
                             ' caller's list is read directly.
-                            Case FilterType.IP_Address : sNameToCompare = New List(Of String)(pIPAddress.ToArray)
+                            Case FilterType.IP_Address : If pIPAddress IsNot Nothing Then sNameToCompare = New List(Of String)(pIPAddress.ToArray)
                             Case FilterType.MAC_Address : sNameToCompare = pMACAddress
                             ' Underscores in the operating system name are compared as spaces.
                             Case FilterType.Operating_System : sNameToCompare.Add(pOperatingSystem.Replace("_", " "))
@@ -478,9 +477,9 @@ Partial Public Class clsApplicationData
                         If m_GroupMembers(I).CompareType = CompareType.CompareNone Then m_GroupMembers(I).CalculateCompareMethod()
                         If sNameToCompare Is Nothing = False Then
                             For Each sName As String In sNameToCompare
-                                ' Empty client values are skipped, so a blank field never matches
-                                ' any filter.
-                                If sName.Length > 0 Then
+                                ' Empty or Nothing client values are skipped, so a blank field never
+                                ' matches any filter.
+                                If Not String.IsNullOrEmpty(sName) Then
                                     Select Case m_GroupMembers(I).CompareType
                                         Case CompareType.CompareEquals
                                             ' The client value is upper-cased and compared

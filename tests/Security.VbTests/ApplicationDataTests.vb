@@ -47,6 +47,12 @@ Public Class ApplicationDataTests
         group.SetReferenceToApplicationData(data)
         Assert.Same(group, data.Groups.AddNewGroup(group))
         Assert.Null(data.Groups.AddNewGroup(group))
+        ' Entire Network stays first when a group sorting before it is added.
+        Dim art As New clsApplicationData.clsGroups.clsGroup
+        art.GroupNameAndType.GroupName = "Art"
+        art.SetReferenceToApplicationData(data)
+        data.Groups.AddNewGroup(art)
+        Assert.Equal("Entire Network", data.Groups.GroupsList(0).GroupNameAndType.GroupName)
         Dim hashBefore = data.Groups.GroupsMD5Hash
         Assert.True(group.AddGroupMember("alice", FilterType.Username))
         data.Groups.GenerateGroupMD5Hash()
@@ -59,6 +65,15 @@ Public Class ApplicationDataTests
         Assert.True(data.Groups.RenameGroup("Science", "Physics"))
         Assert.Null(data.Groups.GetGroupDetails("Science"))
         Assert.Equal("alice", data.Groups.GetGroupDetails("Physics").GroupMembers.Single().MemberName)
+        ' A host-name member is matched on the client's host name. An empty member and an exempt
+        ' user ("!" in front) leave the others in the group.
+        Assert.True(group.AddGroupMember("HOST1", FilterType.Host_Name))
+        Assert.True(group.isUserInGroup("PC1", "zed", none, none, none, "", "", "", "HOST1", "", "", ""))
+        group.AddGroupMember("bob", FilterType.Username)
+        group.AddGroupMember("!alice", FilterType.Username)
+        group.AddGroupMember("", FilterType.Username)
+        Assert.False(group.isUserInGroup("PC1", "alice", none, none, none, "", "", "", "", "", "", ""))
+        Assert.True(group.isUserInGroup("PC1", "bob", none, none, none, "", "", "", "", "", "", ""))
         Assert.True(data.Groups.RemoveGroup("Physics"))
         Assert.Null(data.Groups.GetGroupDetails("Physics"))
     End Sub
