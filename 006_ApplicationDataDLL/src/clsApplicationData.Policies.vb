@@ -250,8 +250,8 @@ Partial Public Class clsApplicationData
     End Sub
 
     ''' <summary>
-    ''' Returns False only when saving is not allowed. A failed write is swallowed and still
-    ''' returns True.
+    ''' Returns False when saving is not allowed or the write fails. A failed write is logged and
+    ''' the changes stay marked for saving.
     ''' </summary>
     Public Function SaveChanges() As Boolean
       Try
@@ -268,10 +268,16 @@ Partial Public Class clsApplicationData
             If m_ChangesNeedSaving Then
               Try
                 ' GetAllPoliciesInformationAsString clears m_ChangesNeedSaving by regenerating
-                ' the cache, so each change set is written at most once. WriteNew replaces the
-                ' whole file.
+                ' the cache, so each change set is written once unless the write fails. WriteNew
+                ' replaces the whole file.
                 ReadToOrWriteToTextFile(m_ReferenceToApplicationData.TaltetraPoliciesFilename, GetAllPoliciesInformationAsString(False), ReadOrWrite.WriteNew, False)
               Catch ex As Exception
+                m_ChangesNeedSaving = True
+                Try
+                  m_ReferenceToApplicationData.m_DebugLog.AddDebugLog(ex)
+                Catch ex2 As Exception
+                End Try
+                Return False
               End Try
             End If
           Catch ex As Exception
@@ -467,8 +473,8 @@ Partial Public Class clsApplicationData
     End Function
 
     ''' <summary>
-    ''' Orders names case-insensitively. When x sorts after y and x starts with "&lt;Entire
-    ''' Network", x is moved ahead, so those policies end up at the top. The Left checks are also
+    ''' Orders names case-insensitively. Names starting with "&lt;Entire Network" sort ahead of
+    ''' all others, so those policies end up at the top. The Left checks are also
     ''' case-insensitive under Option Compare Text.
     ''' </summary>
     Private Function SortPolicies(ByVal x As clsPolicy, ByVal y As clsPolicy) As Integer
@@ -491,12 +497,12 @@ Partial Public Class clsApplicationData
           'If we reach this point we can compare the two policiy names
           'we ALWAYS want the entire network policiy names to be at the top
           Dim lngResult As Integer = String.Compare(x.PolicyName, y.PolicyName, True)
-          If lngResult = 1 Then
-            If Left(x.PolicyName, 15) = "<Entire Network" Then
-              lngResult = -1
-            ElseIf Left(y.PolicyName, 15) = "<Entire Network" Then
-              lngResult = 1
-            End If
+          Dim blnXIsEntireNetwork As Boolean = (Left(x.PolicyName, 15) = "<Entire Network")
+          Dim blnYIsEntireNetwork As Boolean = (Left(y.PolicyName, 15) = "<Entire Network")
+          If blnXIsEntireNetwork AndAlso Not blnYIsEntireNetwork Then
+            lngResult = -1
+          ElseIf blnYIsEntireNetwork AndAlso Not blnXIsEntireNetwork Then
+            lngResult = 1
           End If
 
           Return lngResult
