@@ -749,6 +749,8 @@ Partial Public Class clsApplicationData
                     Catch ex2 As Exception
 
                     End Try
+
+                    Return -1
                 End Try
             End Function
 
