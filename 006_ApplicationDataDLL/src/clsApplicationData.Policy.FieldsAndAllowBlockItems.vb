@@ -104,6 +104,8 @@ Partial Public Class clsApplicationData
                     End Try
                 End Try
 
+                Return -1
+
             End Function
 
             ''' <summary>
@@ -140,6 +142,8 @@ Partial Public Class clsApplicationData
                     End Try
                 End Try
 
+                Return -1
+
             End Function
             ''' <summary>
             ''' Gets the ID for a mime item string
@@ -174,6 +178,8 @@ Partial Public Class clsApplicationData
 
                     End Try
                 End Try
+
+                Return -1
 
             End Function
 
