@@ -91,6 +91,8 @@ Partial Public Class clsApplicationData
 
                 For i = 0 To m_AppliedActionListPolicies.Count - 1
 
+                    l_SecondsTilEnd = CurrentTime - m_AppliedActionListPolicies(i).PolicyBecameActiveAt
+
                     ' Policies that can no longer be found are skipped.
                     x = m_ReferenceToApplicationData.m_Policies.GetPolicyDetails("", m_AppliedActionListPolicies(i).PolicyID)
 
@@ -401,7 +403,6 @@ Partial Public Class clsApplicationData
                         End Select
                     End If
 
-                    l_SecondsTilEnd = CurrentTime - m_AppliedActionListPolicies(i).PolicyBecameActiveAt
                 Next
 
             Catch ex As Exception
@@ -481,7 +482,7 @@ Partial Public Class clsApplicationData
                                             If l_priority = tempitems.Item(j).PriorityOfPolicySettingThis AndAlso Not String.IsNullOrEmpty(tempitems.Item(j).GroupSettingParameters) Then
                                                 Select Case y.SettingType
                                                     Case GroupSettingType.DenyRemoteViewingAndControl
-                                                        If CInt(tempitems.Item(j).GroupSettingParameters) > CInt(y.SettingParamaters) Then
+                                                        If CInt(tempitems.Item(j).GroupSettingParameters) < CInt(y.SettingParamaters) Then
                                                             l_SetGroupSettings = False
                                                         End If
                                                 End Select
