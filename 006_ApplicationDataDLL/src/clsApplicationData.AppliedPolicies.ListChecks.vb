@@ -374,7 +374,7 @@ NextPolicy:
                                 End If
                                 'end added 020710 ------------
                                 'Now and 070410 check whitelist
-                                CheckWhiteListPolicies(pResult, pResourceName, False, True, True, False, False, False)
+                                CheckWhiteListPolicies(pResult, pResourceName, False, True, False, False, False, False)
                                 If pResult.Result <> ResourceQueryResult.Allowed Then
                                     Exit For
                                 End If
@@ -505,6 +505,7 @@ NextPolicy:
 
                             If lIsMatch = True Then
                                 pResult.Result = ResourceQueryResult.BlockedWindowClass
+                                pResult.BlockSeverityLevel = pPolicy.BlockList.Item(x).BlockSeverityLevel
                                 pResult.ReasonBlockedForViolation = pPolicy.BlockList.Item(x).ItemName
                                 pResult.ReasonBlockedForDisplay = pPolicy.BlockList.Item(x).ItemNameForDisplayOnWorkstation
                                 pResult.DetectOnly = pPolicy.BlockList.Item(x).DetectOnly
