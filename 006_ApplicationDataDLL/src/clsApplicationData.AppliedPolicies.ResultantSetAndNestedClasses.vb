@@ -175,6 +175,7 @@ Partial Public Class clsApplicationData
 
 
                 End Select
+                Return True
             Catch ex As Exception
                 ' Logging sits in its own Try because building the message or calling the
                 ' debug log can throw too. The second level retries with a fixed message. The
