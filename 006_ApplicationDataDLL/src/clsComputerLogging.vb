@@ -117,7 +117,7 @@ Public Class clsComputerLogging
             Try
                 If String.IsNullOrEmpty(p_UseThisDate) Then p_UseThisDate = m_TodaysDate
                 '...load up any todays logs into memory...
-                Dim l_String As String = (m_LogFileLocation & "\" & p_UseThisDate).Replace("\\", "\")
+                Dim l_String As String = Path.Combine(m_LogFileLocation, p_UseThisDate)
 
                 If System.IO.Directory.Exists(l_String) Then
 
@@ -190,13 +190,13 @@ Public Class clsComputerLogging
         Public Sub SaveTodaysLogs(ByVal p_ClearAllData As Boolean)
             Try
                 '...this is where we save logs...
-                Dim l_StringToSaveTo As String = (m_LogFileLocation & "\" & m_TodaysDate).Replace("\\", "\")
+                Dim l_StringToSaveTo As String = Path.Combine(m_LogFileLocation, m_TodaysDate)
                 If Not System.IO.Directory.Exists(l_StringToSaveTo) Then System.IO.Directory.CreateDirectory(l_StringToSaveTo)
 
                 For Looper As Integer = 0 To m_ComputerList.Count - 1
                     If m_ComputerList(Looper).HasChanges Then
                         Try
-                            Dim l_FileToSaveTo As String = (l_StringToSaveTo & "\" & m_ComputerList(Looper).ComputerName & ".txt").Replace("\\", "\")
+                            Dim l_FileToSaveTo As String = Path.Combine(l_StringToSaveTo, m_ComputerList(Looper).ComputerName & ".txt")
                             ' The computer name comes from incoming log packets. If a name holds a
                             ' separator or "..", the file would resolve outside the day folder, so
                             ' that computer is not written.
@@ -1209,7 +1209,7 @@ Public Class clsComputerLogging
                 ' Idle pass: a WentIdle for this user starts an idle span. WentActive, LogOff,
                 ' Shutdown or Startup ends it. Only LogOff and Shutdown/Startup mark the total as
                 ' an estimate.
-                If m_ComputerLogs(Looper).LogType = ComputerLogType.WentIdle And String.Compare(m_ComputerLogs(Looper).Data2, p_Username, True) = 0 Then
+                If m_ComputerLogs(Looper).LogType = ComputerLogType.WentIdle And String.Compare(m_ComputerLogs(Looper).Data2, p_Username, True) = 0 And String.IsNullOrEmpty(l_LoggedInAt) Then
                     '...they've started going idle so record the date...
                     l_LoggedInAt = m_ComputerLogs(Looper).Data1
                 ElseIf Not String.IsNullOrEmpty(l_LoggedInAt) Then

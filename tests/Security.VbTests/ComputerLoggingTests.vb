@@ -85,6 +85,7 @@ Public Class ComputerLoggingTests
         ' Packets as clients send them: events with their time in Data1, totals of idle and online seconds.
         server.AddLog(LineV1(clsComputerLogging.ComputerLogType.Logon, "PC1", "2024-03-05 08:00:00", "alice"))
         server.AddLog(LineV1(clsComputerLogging.ComputerLogType.WentIdle, "PC1", "2024-03-05 08:30:00", "alice"))
+        server.AddLog(LineV1(clsComputerLogging.ComputerLogType.WentIdle, "PC1", "2024-03-05 08:40:00", "alice"))
         server.AddLog(LineV1(clsComputerLogging.ComputerLogType.WentActive, "PC1", "2024-03-05 08:45:00", "alice"))
         server.AddLog(LineV1(clsComputerLogging.ComputerLogType.LogOff, "PC1", "2024-03-05 09:00:00", "alice"))
         server.AddLog(LineV1(clsComputerLogging.ComputerLogType.TimeOnline, "PC1", "7200"))
@@ -112,6 +113,8 @@ Public Class ComputerLoggingTests
         Assert.Equal(2, rows.Count)
         Assert.Equal({"PC1", "1", "01:00:00", "00:15:00", "02:00:00"}, rows("PC1").Cells.Cast(Of Cell).Take(5).Select(Function(c) c.Text))
         Assert.Equal("alice", rows("PC1").Nodes(0).Text)
+        ' A second WentIdle in a row adds the first idle span and starts a new one.
+        Assert.Equal("00:15:00", rows("PC1").Nodes(0).Cells(3).Text)
         Assert.Equal(900 + 3600, wasted)
     End Sub
 End Class
