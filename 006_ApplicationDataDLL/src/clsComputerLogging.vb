@@ -60,8 +60,11 @@ Public Class clsComputerLogging
         Try
             ' Both calls reset their own baselines. Calling them anywhere else splits the deltas,
             ' and each second is reported only once.
-            Dim l_Idle As Long = ClientSide.GetIdleTimeSinceLastUpdate
-            Dim l_Online As Long = ClientSide.GetSystemOnlineTimeSinceLastUpdate
+            Dim l_Idle, l_Online As Long
+            SyncLock ClientSide
+                l_Idle = ClientSide.GetIdleTimeSinceLastUpdate
+                l_Online = ClientSide.GetSystemOnlineTimeSinceLastUpdate
+            End SyncLock
             RaiseEvent IdleTimeAndOnlineTime(l_Idle, l_Online)
         Catch ex As Exception
 

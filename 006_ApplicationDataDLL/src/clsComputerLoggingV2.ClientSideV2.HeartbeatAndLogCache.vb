@@ -22,6 +22,7 @@ Partial Public Class clsComputerLoggingV2
         Private m_LastSystemUpTime As Long = SystemUpTime()
 
         Private m_CachedComputerLogs As New clsComputerLogsV2
+        Private ReadOnly m_CacheLock As New Object
         Private m_ComputerName As String = Environment.MachineName
         ''' <summary>
         ''' When empty, each heartbeat is logged once, under m_ComputerName. When set, the same
@@ -64,6 +65,7 @@ Partial Public Class clsComputerLoggingV2
         ''' </summary>
         Public Sub GenerateAutomaticEventsIfDateHasChanged(ByVal p_MachineToLog As String)
             Dim l_NewDate As String = Now.ToString("yyyy-MM-dd")
+            SyncLock m_CacheLock
 
             If l_NewDate <> m_CurrentDate Then
                 'the date has changed so add in lines to take the log back to the start of the day
@@ -169,6 +171,7 @@ Partial Public Class clsComputerLoggingV2
                 ' call on the same day finds the dates equal and adds nothing.
                 m_CurrentDate = l_NewDate
             End If
+            End SyncLock
         End Sub
 
         ''' <summary>
@@ -179,13 +182,17 @@ Partial Public Class clsComputerLoggingV2
             Dim lines() As String
             lines = Split(p_LogAsString, vbNewLine)
 
-            For loopIndex As Integer = 0 To lines.Length - 1
-                If lines(loopIndex).Length <> 0 Then m_CachedComputerLogs.AddLog(lines(loopIndex))
-            Next
+            SyncLock m_CacheLock
+                For loopIndex As Integer = 0 To lines.Length - 1
+                    If lines(loopIndex).Length <> 0 Then m_CachedComputerLogs.AddLog(lines(loopIndex))
+                Next
+            End SyncLock
         End Sub
 
         Public Function GetAllCachedLogs(ByVal p_SortList As Boolean) As String
-            Return m_CachedComputerLogs.Item(p_SortList)
+            SyncLock m_CacheLock
+                Return m_CachedComputerLogs.Item(p_SortList)
+            End SyncLock
         End Function
 
         ''' <summary>
@@ -195,6 +202,7 @@ Partial Public Class clsComputerLoggingV2
         ''' </summary>
         Public Function GenerateEntryForOnlineTimeSinceLastUpdate() As Long
             Dim l_Diff As Long
+            SyncLock m_CacheLock
             Dim l_CurrentTickCount As Long = SystemUpTime()
 
             l_Diff = l_CurrentTickCount - m_LastSystemUpTime
@@ -205,6 +213,7 @@ Partial Public Class clsComputerLoggingV2
             AddLogToCache(ComputerLogTypeV2.OnlineHeartbeatStart, "", CStr(l_Diff), "", m_ComputerName)
             If m_PhyicalMachine <> "" Then AddLogToCache(ComputerLogTypeV2.OnlineHeartbeatStart, "", CStr(l_Diff), "", m_PhyicalMachine)
             Return l_Diff
+            End SyncLock
         End Function
 
         ''' <summary>
@@ -233,6 +242,7 @@ Partial Public Class clsComputerLoggingV2
         End Sub
 
         Public Sub SaveLogCache(ByVal p_SortList As Boolean, ByVal p_ClearLogsAfter As Boolean)
+            SyncLock m_CacheLock
             Try
                 ' With nothing cached the method returns before writing, so an earlier cache file
                 ' is left as it is.
@@ -241,16 +251,19 @@ Partial Public Class clsComputerLoggingV2
                 ' Replaces any existing cache file rather than appending to it.
                 System.IO.File.WriteAllText(AppDomain.CurrentDomain.BaseDirectory & "\ComputerLogsCache.txt", l_ComputerLogsAsText)
 
-                ' The clear comes after the write. If the write throws, the exception is swallowed
-                ' and the logs stay in memory.
+                ' The clear comes after the write. If the write throws, the exception is passed
+                ' to the caller and the logs stay in memory.
                 If p_ClearLogsAfter Then
                     m_CachedComputerLogs.ComputerLogs.Clear()
                 End If
             Catch ex As Exception
+                Throw
             End Try
+            End SyncLock
         End Sub
 
         Public Sub LoadLogCache()
+            SyncLock m_CacheLock
             If System.IO.File.Exists(AppDomain.CurrentDomain.BaseDirectory & "\ComputerLogsCache.txt") Then
                 ' Anything already cached in memory is discarded and replaced by the file's lines.
                 m_CachedComputerLogs.ComputerLogs.Clear()
@@ -269,6 +282,7 @@ Partial Public Class clsComputerLoggingV2
                 Catch ex As Exception
                 End Try
             End If
+            End SyncLock
         End Sub
 
         ''' <summary>

@@ -516,7 +516,9 @@ Partial Public Class clsComputerLoggingV2
 #Region "Computer Logging Client Side Functions"
     Public Sub ClearLogCache(p_DeleteCacheFileToo As Boolean)
       ' The in-memory cache is always cleared. Errors while deleting the file are ignored.
-      m_CachedComputerLogs.ComputerLogs.Clear()
+      SyncLock m_CacheLock
+        m_CachedComputerLogs.ComputerLogs.Clear()
+      End SyncLock
       Try
         If p_DeleteCacheFileToo = True Then
           If File.Exists(System.AppDomain.CurrentDomain.BaseDirectory & "\ComputerLogsCache.txt") = True Then
@@ -607,6 +609,7 @@ Partial Public Class clsComputerLoggingV2
     End Sub
 
     Public Sub AddLogToCache(p_ComputerLogTypeV2 As ComputerLogTypeV2, p_Username As String, p_ExtraInformation As String, p_SessionID As String, p_MachineToLog As String)
+      SyncLock m_CacheLock
       Dim StolenLine As String = ""
       GenerateAutomaticEventsIfDateHasChanged(StolenLine, p_MachineToLog)
 
@@ -674,6 +677,7 @@ Partial Public Class clsComputerLoggingV2
       End Select
       ' Every log type is cached, whether or not it changed the tracked state.
       m_CachedComputerLogs.AddLog(TempLog)
+      End SyncLock
 
     End Sub
 
