@@ -126,11 +126,11 @@ Partial Public Class clsComputerLoggingV2
                             If Line.Length <> 0 Then
                                 TempComputerLog.AddLog(Line)
                                 ' Once the entry has a name, later lines never replace it. The
-                                ' name and date stamp come from the first log, so the whole entry
-                                ' is filed under that log's date.
+                                ' name comes from the first log that carries one, and the date stamp
+                                ' from the first log, so the whole entry is filed under that log's date.
                                 If TempComputerLog.ComputerName.Length = 0 Then
                                     '' in rare casses the computer name isn't reported until login 
-                                    TempComputerLog.ComputerName = TempComputerLog.ComputerLogs(0).ComputerName
+                                    TempComputerLog.ComputerName = TempComputerLog.ComputerLogs(TempComputerLog.ComputerLogs.Count - 1).ComputerName
                                     TempComputerLog.DateStamp = TempComputerLog.ComputerLogs(0).DateStamp
                                 End If
 
