@@ -358,8 +358,8 @@ Partial Public Class clsComputerLoggingV2
                                             End If
                                             ' If the gap is at most 20 minutes, the heartbeat end
                                             ' stays pending but moves to this idle event's time.
-                                            ' For a longer gap, standby is left at the heartbeat
-                                            ' end and entered at this idle event, and the pending
+                                            ' For a longer gap, standby is entered at the heartbeat
+                                            ' end and left at this idle event, and the pending
                                             ' end is cleared.
                                             If goOnline Then
                                                 Dim newTime As Date = Convert.ToDateTime(computerOfflineObject.DateStamp & " " & computerOfflineObject.TimeStamp)
@@ -377,11 +377,11 @@ Partial Public Class clsComputerLoggingV2
                                                         Me.setComputerIdleInUse(computerOn, computerInStandby, computerSessions, userSessions, computerOfflineObject, comTimeObject, varTimeObject)
                                                     End If
 
-                                                    computerInStandby = False
-                                                    Me.leaveStandby(computerOfflineObject)
-                                                    Me.setComputerIdleInUse(computerOn, computerInStandby, computerSessions, userSessions, computerOfflineObject, comTimeObject, varTimeObject)
                                                     computerInStandby = True
-                                                    Me.enterStandby(.Item(positionIndex)) ' Log out if he did not close it but he went offline instead i.e forget to close
+                                                    Me.enterStandby(computerOfflineObject) ' Log out if he did not close it but he went offline instead i.e forget to close
+                                                    Me.setComputerIdleInUse(computerOn, computerInStandby, computerSessions, userSessions, computerOfflineObject, comTimeObject, varTimeObject)
+                                                    computerInStandby = False
+                                                    Me.leaveStandby(.Item(positionIndex))
                                                     Me.setComputerIdleInUse(computerOn, computerInStandby, computerSessions, userSessions, .Item(positionIndex), comTimeObject, varTimeObject)
                                                     goOnline = False
                                                     computerOfflineObject = Nothing
@@ -755,16 +755,22 @@ sir3:
                         Me.ComputerLoggedOnTime += Me.ComputerInUse.Item(currentIndex).TotalTime
                         Me.ComputerLogons.Add(Me.ComputerInUse.Item(currentIndex).Clone)
                     Next
+                    Dim countedLogons As Integer = 0
                     For currentIndex = 0 To Me.UserLogons.Count - 1
                         ' Entries with TotalTime -1 are left out of the sum.
                         If Not Me.UserLogons.Item(currentIndex).TotalTime = -1 Then
                             Me.TotalUsersLoggedOnTime += Me.UserLogons.Item(currentIndex).TotalTime
+                            countedLogons += 1
                         End If
                     Next
-                    ' The divisor is UserLogons.Count, which also counts the entries with
-                    ' TotalTime -1 that the sum leaves out. Example: times of 30 and 60 plus one
-                    ' entry at -1 give 90 / 3 = 30. With UserLogons empty, the divisor is zero.
-                    Me.AverageUserLoggedOnTime = Me.TotalUsersLoggedOnTime / Me.UserLogons.Count
+                    ' The divisor is the number of entries in the sum, so entries with
+                    ' TotalTime -1 are left out. Example: times of 30 and 60 plus one entry at
+                    ' -1 give 90 / 2 = 45. With no entries in the sum, the average is zero.
+                    If countedLogons > 0 Then
+                        Me.AverageUserLoggedOnTime = Me.TotalUsersLoggedOnTime / countedLogons
+                    Else
+                        Me.AverageUserLoggedOnTime = 0
+                    End If
 
                 End Sub
 
