@@ -302,7 +302,7 @@ Partial Public Class clsComputerLoggingV2
                                 Case ComputerLogTypeV2.Logoff, ComputerLogTypeV2.UserWentActive
                                     'the next logoff or active event for that user
                                     If (TimeLineOfEvents.Item(intUserContinuedEventCounter).SessionID <> UserIdles.Item(intUserIdleCounter).SessionID OrElse String.Compare(TimeLineOfEvents.Item(intUserContinuedEventCounter).Username, UserIdles.Item(intUserIdleCounter).Username, True) <> 0) AndAlso Not (TimeLineOfEvents.Item(intUserContinuedEventCounter).Username = "" And UserIdles.Item(intUserIdleCounter).Username = "No User Logged On") Then
-                                        Continue For
+                                        Exit Select
                                     End If
                                     UserIdles.Item(intUserIdleCounter).DateTimeStampEnd = TimeLineOfEvents.Item(intUserContinuedEventCounter).DateStamp & " " & TimeLineOfEvents.Item(intUserContinuedEventCounter).TimeStamp
                                     UserIdles.Item(intUserIdleCounter).TotalTime = GetTimeElapsedForEvent(UserIdles.Item(intUserIdleCounter))
@@ -381,6 +381,7 @@ Partial Public Class clsComputerLoggingV2
                     For Each objUseTime In ComputerInUse
 
                         intLogonEventIndex = objUseTime.EventIndexInList + 1
+                        objUseTime.DateTimeStampEnd = TimeLineOfEvents.Item(TimeLineOfEvents.Count - 1).DateStamp & " " & TimeLineOfEvents.Item(TimeLineOfEvents.Count - 1).TimeStamp
                         For intSecondEventCounter = intLogonEventIndex To (TimeLineOfEvents.Count - 1)
                             Select Case TimeLineOfEvents.Item(intSecondEventCounter).LogType
                                 ' Shutdown and StandbyEnter end the period whatever the session.
@@ -412,7 +413,7 @@ Partial Public Class clsComputerLoggingV2
                         'see if consecuative logons by one user can be combined
                         'If you login to a computer from multiple PCs 
                         Dim intComparisonCounter As Integer = intUserIdleCounter + 1
-                        While intComparisonCounter < ComputerInUse.Count - 1
+                        While intComparisonCounter < ComputerInUse.Count
                             If intUserIdleCounter <> intComparisonCounter Then
                                 'same logon time - only count one
                                 Select Case CDate(ComputerInUse.Item(intUserIdleCounter).DateTimeStampBegin).CompareTo(CDate(ComputerInUse.Item(intComparisonCounter).DateTimeStampBegin))
@@ -569,7 +570,7 @@ Partial Public Class clsComputerLoggingV2
                                 Case ComputerLogTypeV2.Shutdown, ComputerLogTypeV2.Logon, ComputerLogTypeV2.Logoff
                                     'the next logon or logoff for that user, or the next shutdown
                                     If (TimeLineOfEvents.Item(intLogoffCounter).LogType = ComputerLogTypeV2.Logon Or TimeLineOfEvents.Item(intLogoffCounter).LogType = ComputerLogTypeV2.Logoff) AndAlso String.Compare(TimeLineOfEvents.Item(intLogoffCounter).Username, UserLogons.Item(intLogonCounter).Username, True) <> 0 AndAlso (TimeLineOfEvents.Item(intLogoffCounter).SessionID.Length <= 0 OrElse String.Compare(TimeLineOfEvents.Item(intLogoffCounter).SessionID, UserLogons.Item(intLogonCounter).SessionID) <> 0) Then
-                                        Continue For
+                                        Exit Select
                                     End If
                                     UserLogons.Item(intLogonCounter).DateTimeStampEnd = TimeLineOfEvents.Item(intLogoffCounter).DateStamp & " " & TimeLineOfEvents.Item(intLogoffCounter).TimeStamp
                                     ' The placeholder username spans time but adds nothing to the
