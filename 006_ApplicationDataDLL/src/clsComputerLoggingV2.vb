@@ -78,8 +78,9 @@ Partial Public Class clsComputerLoggingV2
               Directory = m_LogFileLocation & "\" & m_ComputerList(LoopX).DateStamp
               Dim LogFilePath As String = Directory & "\" & m_ComputerList(LoopX).ComputerName & ".txt"
               ' A computer name or date stamp that resolves outside the log folder is not written.
-              ' It is still dropped by the Clear below.
+              ' It is still dropped below.
               If IsInsideLogFolder(Directory) = False OrElse IsInsideLogFolder(LogFilePath) = False Then
+                m_ComputerList(LoopX).HasChanges = False
                 Continue For
               End If
               HasBeenCreated = False
@@ -110,9 +111,9 @@ Partial Public Class clsComputerLoggingV2
           End Try
         Next
 
-        ' The list is emptied after every pass, whether or not each append succeeded, so the next
-        ' AddLogs starts from nothing.
-        m_ComputerList.Clear()
+        ' Entries without pending changes are removed after every pass. Those whose append
+        ' failed stay in the list for the next pass.
+        m_ComputerList.RemoveAll(Function(c) c.HasChanges = False)
       Catch ex As Exception
 
       End Try
@@ -122,9 +123,14 @@ Partial Public Class clsComputerLoggingV2
     Private Function IsInsideLogFolder(p_Path As String) As Boolean
       ' The trailing separator keeps a sibling folder from matching by prefix. Without it, a base
       ' of "Logs" would accept "Logs2\x.txt".
-      Dim BaseFolder As String = Path.GetFullPath(m_LogFileLocation & "\")
-      Dim FullPath As String = Path.GetFullPath(p_Path)
-      Return FullPath.StartsWith(BaseFolder, StringComparison.OrdinalIgnoreCase)
+      ' A path that cannot be resolved counts as outside.
+      Try
+        Dim BaseFolder As String = Path.GetFullPath(m_LogFileLocation & "\")
+        Dim FullPath As String = Path.GetFullPath(p_Path)
+        Return FullPath.StartsWith(BaseFolder, StringComparison.OrdinalIgnoreCase)
+      Catch ex As Exception
+        Return False
+      End Try
     End Function
 
     Public Sub AddLogs(p_LogData As String)
@@ -670,7 +676,7 @@ Partial Public Class clsComputerLoggingV2
           If m_IsClientService = False Then
             m_WentIdleTimeStamp = ""
             m_WentIdleUser = ""
-            m_LoggedOnSession = ""
+            If m_LoggedOnTimeStamp.Length = 0 Then m_LoggedOnSession = ""
           End If
 
 

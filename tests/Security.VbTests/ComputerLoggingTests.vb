@@ -70,6 +70,14 @@ Public Class ComputerLoggingTests
         Assert.Equal(7200, pc.TotalUsersLoggedOnTime)
         Assert.Equal(1800, pc.UserIdleTime)
         Assert.Equal(8400 / 3600.0 * 0.1 * 0.15, pc.CostOfBeingOnDayRate, 6)
+
+        ' A file that cannot be appended to keeps its entries for the next save.
+        server.AddLogs(LineV2(clsComputerLoggingV2.ComputerLogTypeV2.Startup, "PC5", day, "08:00:00", ""))
+        Directory.CreateDirectory(Path.Combine(server.LogFileLocation, day, "PC5.txt"))
+        server.SaveLogs()
+        Directory.Delete(Path.Combine(server.LogFileLocation, day, "PC5.txt"))
+        server.SaveLogs()
+        Assert.True(File.Exists(Path.Combine(server.LogFileLocation, day, "PC5.txt")))
     End Sub
 
     Private Shared Function LineV1(type As clsComputerLogging.ComputerLogType, pc As String, data1 As String, Optional user As String = "") As String
