@@ -84,6 +84,7 @@ Public Class clsPCredit
                         p_DownloadedData = ""
                     End If
                 Catch ex As Exception
+                    Throw
                 End Try
             End If
 
@@ -118,6 +119,7 @@ Public Class clsPCredit
                         p_DownloadedData = ""
                     End If
                 Catch ex As Exception
+                    Throw
                 End Try
             End If
 
@@ -482,8 +484,7 @@ Public Class clsPCredit
 
         Public Sub Save()
             If m_UsersNeedSaving = False Then Exit Sub
-            ' The flag is cleared before writing, so a write that fails leaves it False until the
-            ' next change sets it again.
+            ' The flag is cleared before writing, and set again if the write fails.
             m_UsersNeedSaving = False
 
             Try
@@ -491,16 +492,23 @@ Public Class clsPCredit
                 Dim myComparison2 As System.Comparison(Of clsPCredit.clsUsers.clsUser) = AddressOf SortUsers
                 ' Users are sorted by name, ignoring case, before writing, so the file is kept in
                 ' alphabetical order.
-                m_UserList.Sort(myComparison2)
+                Using l_TimedLock As modTimeLock.TimedLock = modTimeLock.TimedLock.Lock(m_UserLockObject, 20)
+                    m_UserList.Sort(myComparison2)
+                End Using
                 myComparison2 = Nothing
             Catch
 
             End Try
             Try
                 Using l_TimedLock As modTimeLock.TimedLock = modTimeLock.TimedLock.Lock(m_UserLockObject, 20)
-                    ReadToOrWriteToTextFile(m_SaveFilesToFolder & "Data\PCreditUsers.xml", GetUsersAsStringSerialised(), ReadOrWrite.WriteNew, False)
+                    ' A failed serialise gives an empty string, which is not written over the file.
+                    Dim serialised As String = GetUsersAsStringSerialised()
+                    If (serialised.Length > 0) Then
+                        ReadToOrWriteToTextFile(m_SaveFilesToFolder & "Data\PCreditUsers.xml", serialised, ReadOrWrite.WriteNew, False)
+                    End If
                 End Using
             Catch ex As Exception
+                m_UsersNeedSaving = True
                 Try
                     LogError(ex)
                 Catch ex2 As Exception
@@ -1256,10 +1264,15 @@ Public Class clsPCredit
             Try
 
                 If m_PrintersNeedSaving = False Then Exit Sub
-                ' The flag is cleared before writing, as in the users' Save.
+                ' The flag is cleared before writing, and set again if the write fails, as in the
+                ' users' Save. A failed serialise gives an empty string, which is not written.
                 m_PrintersNeedSaving = False
-                ReadToOrWriteToTextFile(m_SaveFilesToFolder & "Data\PCreditPrinters.xml", GetPrintersAsString(), ReadOrWrite.WriteNew, False)
+                Dim serialised As String = GetPrintersAsString()
+                If (serialised.Length > 0) Then
+                    ReadToOrWriteToTextFile(m_SaveFilesToFolder & "Data\PCreditPrinters.xml", serialised, ReadOrWrite.WriteNew, False)
+                End If
             Catch ex As Exception
+                m_PrintersNeedSaving = True
                 Try
                     LogError(ex)
                 Catch ex2 As Exception

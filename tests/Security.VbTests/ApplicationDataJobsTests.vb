@@ -72,6 +72,14 @@ Public Class ApplicationDataJobsTests
         Assert.Equal(5, reloaded.Printers.GetPrinter("\\srv\laser").ColourCost)
         Assert.True(reloaded.Users.Remove("alice"))
         Assert.Null(reloaded.Users.GetUser("alice"))
+
+        ' A users file that cannot be written leaves the change pending for the next save.
+        Dim blocked = TempFolder() & Path.DirectorySeparatorChar
+        Directory.CreateDirectory(blocked & "Data" & Path.DirectorySeparatorChar & "PCreditUsers.xml")
+        Dim stuck As New clsPCredit(blocked, data)
+        stuck.GetMyCredits("bob", "")
+        stuck.SaveChanges()
+        Assert.True(stuck.Users.UsersNeedSaving)
     End Sub
 
     <Fact>
