@@ -39,6 +39,7 @@ Partial Public Class clsApplicationData
             Catch e As Exception
                 Try
                     If (objService IsNot Nothing) Then
+                        objService.Close()
                         Return (False)
                     End If
                 Catch e2 As Exception
