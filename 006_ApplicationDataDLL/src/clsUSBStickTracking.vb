@@ -89,7 +89,10 @@ Public Class clsUSBStickTracking
                 m_tmrSaveChanges.Stop()
                 m_tmrSaveChanges.Start()
 
-                ReadToOrWriteToTextFile(m_SaveFileLocation, m_Server.Serialise, ReadOrWrite.WriteNew, False)
+                Dim serialised As String = m_Server.Serialise
+                If (serialised.Length > 0) Then
+                    ReadToOrWriteToTextFile(m_SaveFileLocation, serialised, ReadOrWrite.WriteNew, False)
+                End If
                 m_ChangesNeedSaving = False
 
             End Using
@@ -272,9 +275,11 @@ Public Class clsUSBStickTracking
         ''' This clears the known sticks only and leaves the allowed list intact.
         ''' </summary>
         Public Sub ClearSerials()
-            m_KnownUSBSticks.Clear()
-            m_RefToParent.m_ChangesNeedSaving = True
-            m_RefToParent.m_tmrSaveChanges.Start()
+            Using TimedLock.Lock(m_ServerLockObject, 5)
+                m_KnownUSBSticks.Clear()
+                m_RefToParent.m_ChangesNeedSaving = True
+                m_RefToParent.m_tmrSaveChanges.Start()
+            End Using
         End Sub
         Private Function GetIndexOfSerial(ByVal p_Serial As String) As Integer
             For i As Integer = 0 To m_KnownUSBSticks.Count - 1
@@ -308,8 +313,8 @@ Public Class clsUSBStickTracking
                         m_RefToParent.RaiseEvent_ErrorOccured(ex)
                     Catch ex2 As Exception : End Try
                 End Try
-                ' On failure the result is an empty string, and SaveConfiguration writes that as
-                ' the file contents. LoadConfiguration treats an empty file as no data and keeps
+                ' On failure the result is an empty string, and SaveConfiguration then leaves the
+                ' file as it is. LoadConfiguration treats an empty file as no data and keeps
                 ' the current server.
                 Return ""
             End Get
