@@ -20,19 +20,19 @@ Module modLockFile
     ''' <returns>String that specifies the the data</returns>
     ''' <remarks>The overloaded method without the archive path is meant for WebCache on the client side. WriteToTextFile method is there to write the file, need to do the proper timelocking</remarks>
     Public Function ReadToOrWriteToTextFile(ByVal p_FileName As String, ByVal p_DataToSave As String, ByVal p_Operation As ReadOrWrite, Optional ByVal p_ReadFirstLine As Boolean = False) As String
-        ' Stays empty after both write operations and after any failure, so an empty result does
-        ' not separate an empty file from an error.
+        ' Stays empty after both write operations. Any failure is passed on to the caller, so an
+        ' empty result means an empty file rather than an error.
         Dim strData As String = ""
         ' One lock object serves every file, so all reads and writes through this module run one
-        ' at a time. A wait over 10 seconds throws LockTimeoutException, which the empty catch
-        ' below turns into an empty result.
+        ' at a time. A wait over 10 seconds throws LockTimeoutException, which the catch below
+        ' passes on to the caller.
         Try
             'Lock the file
             Using (TimedLock.Lock(m_LockObject))
                 Select Case p_Operation
                     Case ReadOrWrite.Read
-                        ' A missing file makes OpenText throw, and the caller gets an empty
-                        ' string.
+                        ' A missing file makes OpenText throw, and the exception reaches the
+                        ' caller.
                         Using fStream As TextReader = TextReader.Synchronized(File.OpenText(p_FileName))
                             If p_ReadFirstLine Then
                                 ' ReadLine returns Nothing for an empty file, so this result can
@@ -66,7 +66,7 @@ Module modLockFile
                 End Select
             End Using
         Catch ex As Exception
-
+            Throw
         End Try
 
         Return strData
