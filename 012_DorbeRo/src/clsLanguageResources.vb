@@ -30,12 +30,13 @@ Public Class clsLanguageResources
     Private mPhraseList As New List(Of clsPhrase)
 
     ''' <summary>
-    ''' Holds the index of the first sorted phrase for each first-character code, and 0 means the
-    ''' search starts at the top. SortAndIndexPhrases fills it from whichever list it is given,
-    ''' including the master list loaded in SaveChanges.
+    ''' Holds, for each first-character code, an index at or before its first sorted phrase; -1
+    ''' means none is set, so the search starts at the top. SortAndIndexPhrases fills it from
+    ''' whichever list it is given, including the master list loaded in SaveChanges.
     ''' </summary>
-    Private charLocations(255) As Integer
+    Private charLocations() As Integer = Enumerable.Repeat(-1, 256).ToArray()
     Private changesNeedSaving As Boolean = False
+    Private mLoadFailed As Boolean = False
 
     Public Class clsPhrase
         Private mEnglishVersion As String = ""
@@ -165,7 +166,7 @@ Public Class clsLanguageResources
             ' Characters whose code falls outside 0-255 throw here, which leaves the scan starting
             ' at index 0.
             Try
-                pMyIndex = charLocations(pCharAsInt)
+                pMyIndex = Math.Max(charLocations(pCharAsInt), 0)
             Catch ex As Exception
                 'Do Nothing, this just needed to avoid an attempt to read a non-
                 ' existant array element.
@@ -267,14 +268,13 @@ Public Class clsLanguageResources
         Else
             For i As Integer = 0 To p_Variables.Length - 1
                 p_Phrase = Replace(p_Phrase, "{" & i & "}", p_Variables(i))
-                p_Phrase = Replace(p_Phrase, "<BR>", vbCrLf)
             Next
-            Return p_Phrase
+            Return Replace(p_Phrase, "<BR>", vbCrLf)
         End If
     End Function
     ''' <summary>
-    ''' Replaces the contents of p_PhraseList. The built-in resource is used only when the file does
-    ''' not exist.
+    ''' Replaces the contents of p_PhraseList, unless the file exists but cannot be read. The
+    ''' built-in resource is used only when the file does not exist.
     ''' </summary>
     Public Sub LoadLanguageFile(p_PhraseList As List(Of clsPhrase))
         Dim iStopWatchTick As Integer = System.Environment.TickCount
@@ -283,6 +283,7 @@ Public Class clsLanguageResources
         Dim mPhraseArray() As String = New String(0) {}
 
         Try
+            mLoadFailed = False
             If System.IO.File.Exists(sLanguageFile) = True Then
                 Try
                     Dim mStreamReader As System.IO.StreamReader
@@ -293,6 +294,8 @@ Public Class clsLanguageResources
                     mPhraseArray = Split(sLanguageAsString, vbNewLine)
                     mStreamReader.Close()
                 Catch ex As Exception
+                    mLoadFailed = True
+                    Throw
                 End Try
             Else
                 mPhraseArray = Split(My.Resources.LanguageResources.ToString, vbNewLine)
@@ -360,8 +363,8 @@ Public Class clsLanguageResources
                     If pCurrChar <> pPrevChar Then
                         pPrevChar = pCurrChar
                         pCurrCharAsInt = Asc(pCurrChar)
-                        ' Only the first position seen for a code is kept.
-                        If charLocations(pCurrCharAsInt) = 0 Then
+                        ' The lowest position seen for a code is kept.
+                        If charLocations(pCurrCharAsInt) = -1 OrElse pPhraseIndex < charLocations(pCurrCharAsInt) Then
                             charLocations(pCurrCharAsInt) = pPhraseIndex
                         End If
                     End If
@@ -387,6 +390,10 @@ Public Class clsLanguageResources
             Dim sLanguageFile As String = System.AppDomain.CurrentDomain.BaseDirectory & "LanguageResources.txt"
             Dim pMasterPhraseList As New List(Of clsLanguageResources.clsPhrase)
             LoadLanguageFile(pMasterPhraseList)
+            If mLoadFailed = True Then
+                changesNeedSaving = True
+                Exit Sub
+            End If
             Dim pFound As Boolean = False
             For j As Integer = 0 To mPhraseList.Count - 1
                 'Only add English and English Example changes for now.

@@ -19,8 +19,11 @@ Public Class CollectFileTests
     Public Sub New()
         Directory.CreateDirectory(temp)
         ' English, example, French, Spanish, German, Portuguese, Chinese; "View Files" is not in it.
+        ' Sorted, the phrases starting with "A" and "a" take turns.
         File.WriteAllText(PhraseFile,
             "Ask For Files" & vbTab & vbTab & "Demander les fichiers" & vbTab & vbTab & vbTab & vbTab & vbTab & vbCrLf &
+            "ask me" & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & vbCrLf &
+            "Asking" & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & vbTab & vbCrLf &
             "Collect Files" & vbTab & vbTab & "Collecter les fichiers" & vbTab & vbTab & vbTab & vbTab & vbTab & vbCrLf &
             "Received {0} of {1}" & vbTab & vbTab & "Reçu {0} sur {1}" & vbTab & vbTab & vbTab & vbTab & vbTab & vbCrLf)
         modMain.LanguageResources = New clsLanguageResources With {.Language = clsLanguageResources.Languages.French}
