@@ -65,10 +65,12 @@ Public Class clsXMLSerialise
 
 
                 sl = New StreamWriter(p_Filename)
+                Using sl
 
-                xmlStwr.Serialize(sl, p_ClassInstance)
+                    xmlStwr.Serialize(sl, p_ClassInstance)
 
-                sl.Close()
+                    sl.Close()
+                End Using
                 xmlStwr = Nothing
                 Return True
 
