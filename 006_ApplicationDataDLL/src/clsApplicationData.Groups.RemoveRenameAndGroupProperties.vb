@@ -414,16 +414,24 @@ Partial Public Class clsApplicationData
                     ' "100" & Chr(2) & "10" & Chr(2) & "5" & Chr(2) & "200".
                     Dim sSplit As String() = pData.Split(Chr(2))
                     ' Each part is converted to Integer implicitly. A missing or non-numeric part
-                    ' throws, and the exception is swallowed; fields already set stay changed and
-                    ' True is still returned.
-                    m_pCreditDefaultCredits = sSplit(0)
-                    m_pCreditRechargeAmount = sSplit(1)
-                    m_pCreditRechargeOn = sSplit(2)
-                    m_pCreditRechargeToMaximum = sSplit(3)
+                    ' throws before any field is set, and False is returned.
+                    Dim iDefaultCredits As Integer = sSplit(0)
+                    Dim iRechargeAmount As Integer = sSplit(1)
+                    Dim iRechargeOn As Integer = sSplit(2)
+                    Dim iRechargeToMaximum As Integer = sSplit(3)
+                    m_pCreditDefaultCredits = iDefaultCredits
+                    m_pCreditRechargeAmount = iRechargeAmount
+                    m_pCreditRechargeOn = iRechargeOn
+                    m_pCreditRechargeToMaximum = iRechargeToMaximum
                     If m_ReferenceToApplicationData Is Nothing Then Exit Try
                     m_ReferenceToApplicationData.m_Groups.ChangesNeedSaving = True
                 Catch exx As Exception
+                    Try
+                        If m_ReferenceToApplicationData Is Nothing = False Then m_ReferenceToApplicationData.m_DebugLog.AddDebugLog(exx, "")
+                    Catch ex As Exception
 
+                    End Try
+                    Return False
                 End Try
                 Return True
             End Function
@@ -443,10 +451,9 @@ Partial Public Class clsApplicationData
                     For I As Integer = 0 To m_GroupMembers.Count - 1
                         iExclude = False
                         If (m_GroupMembers(I) Is Nothing) Then Continue For
-                        ' Members whose name starts with "!" are never used as a match here. An
-                        ' empty MemberName throws at this point, and the value reached so far is
-                        ' returned.
-                        If m_GroupMembers(I).MemberName.Substring(0, 1) = "!" Then Continue For
+                        ' Members whose name starts with "!", or whose name is empty, are never
+                        ' used as a match here.
+                        If String.IsNullOrEmpty(m_GroupMembers(I).MemberName) OrElse m_GroupMembers(I).MemberName.Substring(0, 1) = "!" Then Continue For
                         sNameToCompare = Nothing
                         sNameToCompare = New List(Of String)
                         Select Case m_GroupMembers(I).MemberFilterType
@@ -456,12 +463,12 @@ Partial Public Class clsApplicationData
                             Case FilterType.Taltetra_Version : sNameToCompare.Add(pTaltetraVersion)
                             ' For IP_Address the list is copied; for AD_Group and MAC_Address the
                             ' caller's list is read directly.
-                            Case FilterType.IP_Address : sNameToCompare = New List(Of String)(pIPAddress.ToArray)
+                            Case FilterType.IP_Address : If pIPAddress IsNot Nothing Then sNameToCompare = New List(Of String)(pIPAddress.ToArray)
                             Case FilterType.MAC_Address : sNameToCompare = pMACAddress
                             ' Underscores in the operating system name are compared as spaces.
                             Case FilterType.Operating_System : sNameToCompare.Add(pOperatingSystem.Replace("_", " "))
                             Case FilterType.Username : sNameToCompare.Add(pUserName)
-                            Case FilterType.Host_Name : sNameToCompare.Add(pComputerName)
+                            Case FilterType.Host_Name : sNameToCompare.Add(p_HostName)
                             Case FilterType.Windows_Session_ID : sNameToCompare.Add(p_WindowsSessionID)
                             Case FilterType.Domain_Name : sNameToCompare.Add(p_DomainName)
                         End Select
@@ -470,9 +477,9 @@ Partial Public Class clsApplicationData
                         If m_GroupMembers(I).CompareType = CompareType.CompareNone Then m_GroupMembers(I).CalculateCompareMethod()
                         If sNameToCompare Is Nothing = False Then
                             For Each sName As String In sNameToCompare
-                                ' Empty client values are skipped, so a blank field never matches
-                                ' any filter.
-                                If sName.Length > 0 Then
+                                ' Empty or Nothing client values are skipped, so a blank field never
+                                ' matches any filter.
+                                If Not String.IsNullOrEmpty(sName) Then
                                     Select Case m_GroupMembers(I).CompareType
                                         Case CompareType.CompareEquals
                                             ' The client value is upper-cased and compared

@@ -70,6 +70,14 @@ Public Class ComputerLoggingTests
         Assert.Equal(7200, pc.TotalUsersLoggedOnTime)
         Assert.Equal(1800, pc.UserIdleTime)
         Assert.Equal(8400 / 3600.0 * 0.1 * 0.15, pc.CostOfBeingOnDayRate, 6)
+
+        ' A file that cannot be appended to keeps its entries for the next save.
+        server.AddLogs(LineV2(clsComputerLoggingV2.ComputerLogTypeV2.Startup, "PC5", day, "08:00:00", ""))
+        Directory.CreateDirectory(Path.Combine(server.LogFileLocation, day, "PC5.txt"))
+        server.SaveLogs()
+        Directory.Delete(Path.Combine(server.LogFileLocation, day, "PC5.txt"))
+        server.SaveLogs()
+        Assert.True(File.Exists(Path.Combine(server.LogFileLocation, day, "PC5.txt")))
     End Sub
 
     Private Shared Function LineV1(type As clsComputerLogging.ComputerLogType, pc As String, data1 As String, Optional user As String = "") As String
@@ -85,6 +93,7 @@ Public Class ComputerLoggingTests
         ' Packets as clients send them: events with their time in Data1, totals of idle and online seconds.
         server.AddLog(LineV1(clsComputerLogging.ComputerLogType.Logon, "PC1", "2024-03-05 08:00:00", "alice"))
         server.AddLog(LineV1(clsComputerLogging.ComputerLogType.WentIdle, "PC1", "2024-03-05 08:30:00", "alice"))
+        server.AddLog(LineV1(clsComputerLogging.ComputerLogType.WentIdle, "PC1", "2024-03-05 08:40:00", "alice"))
         server.AddLog(LineV1(clsComputerLogging.ComputerLogType.WentActive, "PC1", "2024-03-05 08:45:00", "alice"))
         server.AddLog(LineV1(clsComputerLogging.ComputerLogType.LogOff, "PC1", "2024-03-05 09:00:00", "alice"))
         server.AddLog(LineV1(clsComputerLogging.ComputerLogType.TimeOnline, "PC1", "7200"))
@@ -112,6 +121,8 @@ Public Class ComputerLoggingTests
         Assert.Equal(2, rows.Count)
         Assert.Equal({"PC1", "1", "01:00:00", "00:15:00", "02:00:00"}, rows("PC1").Cells.Cast(Of Cell).Take(5).Select(Function(c) c.Text))
         Assert.Equal("alice", rows("PC1").Nodes(0).Text)
+        ' A second WentIdle in a row adds the first idle span and starts a new one.
+        Assert.Equal("00:15:00", rows("PC1").Nodes(0).Cells(3).Text)
         Assert.Equal(900 + 3600, wasted)
     End Sub
 End Class
