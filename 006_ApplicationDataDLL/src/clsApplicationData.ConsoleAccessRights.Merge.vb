@@ -136,12 +136,12 @@ Partial Public Class clsApplicationData
                     If (Not pAccessRight2.GroupsConsoleCanAccess Is Nothing) Then
                         ' The upper bound is Count - 1, so an empty list runs no passes. A
                         ' Nothing list is skipped by the check above.
-                        For i = 0 To pAccessRight2.GroupsConsoleCanAccess.Count - 1-0
+                        For i = 0 To pAccessRight2.GroupsConsoleCanAccess.Count - 1
                             bGroupFound = False
                             If (Not pAccessRight1.GroupsConsoleCanAccess Is Nothing) Then
                                 ' The inner loop does not stop at the first match. Every entry
                                 ' in pAccessRight1 with the same name is raised.
-                                For j = 0 To pAccessRight1.GroupsConsoleCanAccess.Count - 1-0
+                                For j = 0 To pAccessRight1.GroupsConsoleCanAccess.Count - 1
                                     ' Group names match ignoring case, so entries whose names
                                     ' differ only in letter case are treated as the same
                                     ' group.
@@ -193,10 +193,10 @@ Partial Public Class clsApplicationData
                         ' ignoring case, access only rises, and extended rights are copied on
                         ' a raise to ModifyAccess. bGroupFound is reused as the found flag for
                         ' policies.
-                        For i = 0 To pAccessRight2.PoliciesConsoleCanAccess.Count - 1-0
+                        For i = 0 To pAccessRight2.PoliciesConsoleCanAccess.Count - 1
                             bGroupFound = False
                             If (Not pAccessRight1.PoliciesConsoleCanAccess Is Nothing) Then
-                                For j = 0 To pAccessRight1.PoliciesConsoleCanAccess.Count - 1-0
+                                For j = 0 To pAccessRight1.PoliciesConsoleCanAccess.Count - 1
                                     ' Policy names match ignoring case, as group names do.
                                     If (String.Compare(pAccessRight2.PoliciesConsoleCanAccess.Item(i).PolicyName, pAccessRight1.PoliciesConsoleCanAccess.Item(j).PolicyName, True) = 0) Then
                                         If (pAccessRight1.PoliciesConsoleCanAccess.Item(j).AccessType < pAccessRight2.PoliciesConsoleCanAccess.Item(i).AccessType) Then
