@@ -19,8 +19,8 @@ Partial Public Class clsApplicationData
                     Get
                         ' The field order here is the stored format, and each position must match
                         ' the index read in the setter. Booleans are written as True or False, and
-                        ' enums as their integer values. EntityName must not contain a comma, or
-                        ' every later field moves by one.
+                        ' enums as their integer values. A comma in EntityName is written as it is;
+                        ' the setter joins the extra fields back into the name.
                         Return mCanAccessTaltetraConsole & "," & mFullAccess & "," & mEntityName & "," & CInt(mEntityType) & "," & mAllowedToAddGroups & "," & mAllowedToAddPolicies & "," & mPasswordNeeded & "," & m_MustEnterTaltetraPasswordToAccessConsole & "," & ViewThumbnails & "," & ViewRoomLayout & "," & CanLockGroup & "," & CanLockInternet & "," & CanDisablePrinting & "," & CanMuteSound & "," & CanDisableUSB & "," & CanLockUser & "," & CanBroadcast & "," & CanScreenshot & "," & CanRecordScreen & "," & CanSendMessage & "," & CanCreateForum & "," & CInt(CanUseExam) & "," & CanQuickQuestion & "," & CanSendFiles & "," & CanRunAsOnSendFile & "," & CanCollectFiles & "," & CanRunWebandFile & "," & CanRunAsOnRunWebandFile & "," & CanAssignTask & "," & CanPowerOn & "," & CanPowerOff & "," & CanRestart & "," & CanLogOn & "," & CanLogOff & "," & CanStandby & "," & CanHibernate & "," & CanLockStation & "," & CanUnlockStation & "," & CanUseBlockList & "," & CanUseAllowList & "," & CanUseKeywordList & "," & CInt(CanUseAdvancedPolicies) & "," & CInt(CanUseLogViewer) & "," & CanDisableADAccounts & "," & CanEnableAdAccounts & "," & CanChangePasswords & "," & CanAccessRemoteTaskManager & "," & CanUseRemoteCommandPrompt & "," & CanRemoteFileSearch & "," & CanRemoteMimicScript & "," & CanAccessInventoryViewer & "," & EventViewer & "," & EventAllowedToClear & "," & CanAdminYouID & "," & CanDeployMsi & "," & CanAdminSoftwareLicencing & "," & CanAccessResourceGraphs & "," & CanAdminPowerManagement & "," & CanAdminUsbTracking & "," & CInt(CanAdminPrintManagement) & "," & ShowViolationsInConsole & "," & ShowViolationAlerts & "," & AdminRequestAssistance & "," & ShowRequestAssistanceAlerts & "," & ShowAlertsInConsole & "," & ShowGeneralWorkstationAlerts & "," & CInt(AllowedToAccessPersonalGroup) & "," & CanViewWorkstations & "," & CanViewConsoles & "," & AllowedToControl & "," & CanTalkAndListen & "," & BypassRemoteControlSecurity & "," & ConfirmOnRemoteView & "," & CInt(FavouritesAccessLevel) & "," & m_BasicConsole & "," & CanLogOniOS & "," & CanLogOffiOS
                     End Get
                     Set(ByVal value As String)
@@ -28,6 +28,9 @@ Partial Public Class clsApplicationData
                         ' of the getter and read under its own length check. That way shorter,
                         ' older lines still load.
                         Dim lst() As String = value.Split(",".ToCharArray)
+                        ' A line longer than the 77 fields the getter writes holds a name with
+                        ' commas, so the fields from index 2 that make up the name are joined again.
+                        If lst.Length > 77 Then lst = lst.Take(2).Concat({String.Join(",", lst, 2, lst.Length - 76)}).Concat(lst.Skip(lst.Length - 74)).ToArray()
                         ' Indexes 0 to 73 are always present. A line with fewer than 74 fields is
                         ' skipped entirely and leaves every right as it was.
                         Dim c As Int32 = 74 'increment as new access rights are added

@@ -29,7 +29,10 @@ Partial Public Class clsApplicationData
                             p_DownloadedData = ""
                         End If
                     Catch ex As Exception
+                        ' A groups file that exists but can't be read is left as it is, with the
+                        ' groups loaded before, rather than replaced by the defaults.
                         m_DebugLog.AddDebugLog(ex, "")
+                        Exit Sub
                     End Try
                 End If
                 If p_DownloadedData.Length > 0 Then
@@ -97,8 +100,7 @@ Partial Public Class clsApplicationData
         Try
             Using _TimedLock As TimedLock = TimedLock.Lock(m_LockObject, 10)
                 lDataProtectionNeeded = False
-                ' Same flow as LoadGroups, except disk read and decompression failures here are
-                ' not logged.
+                ' Same flow as LoadGroups, except decompression failures here are not logged.
                 If p_DownloadedData.Length = 0 Then
                     'Policies settings not provisioned, so load from disk
                     lDataProtectionNeeded = True
@@ -109,6 +111,8 @@ Partial Public Class clsApplicationData
                             p_DownloadedData = ""
                         End If
                     Catch ex As Exception
+                        m_DebugLog.AddDebugLog(ex, "")
+                        Exit Sub
                     End Try
                 End If
                 If p_DownloadedData.Length > 0 Then
@@ -183,8 +187,8 @@ Partial Public Class clsApplicationData
                 m_DebugLog.AddDebugLog(ex, "")
             End Try
         End Try
-        ' Runs after the lock is released and on every path, including defaults. An exception from
-        ' any item stops the remaining items without being logged.
+        ' Runs after the lock is released and on every path but an unreadable file, including
+        ' defaults. An exception from any item stops the remaining items without being logged.
         Try
             For Each lPolicy In m_Policies.PolicyList
                 For Each lBlockListItem In lPolicy.BlockList

@@ -75,9 +75,8 @@ Partial Public Class clsApplicationData
         End Function
 
         ''' <summary>
-        ''' Exceptions are caught without returning False. A missing service, a service already
-        ''' stopped, or a wait past 10 seconds all return True. False comes only from the status
-        ''' check after the wait.
+        ''' A service already stopped returns True. A missing service, or one still running after
+        ''' the 10-second wait, returns False.
         ''' </summary>
         Public Function StopService(ByVal pWait As Boolean) As Boolean
             Dim objService As System.ServiceProcess.ServiceController = Nothing
@@ -95,6 +94,11 @@ Partial Public Class clsApplicationData
                 If objService IsNot Nothing Then
                     objService.Close()
                 End If
+                Try
+                    Return (objService.Status = ServiceProcess.ServiceControllerStatus.Stopped)
+                Catch e2 As Exception
+                    Return (False)
+                End Try
             End Try
             Return (True)
         End Function

@@ -201,6 +201,7 @@ Public Class ApplicationDataJobsTests
             Assert.False(service.Started())
             Assert.True(service.StopService(True))     ' already stopped
             Assert.False(New clsApplicationData.clsServiceControl("nosuchservice").Started())
+            Assert.False(New clsApplicationData.clsServiceControl("nosuchservice").StopService(True))
         Finally
             Environment.SetEnvironmentVariable("SERVICE_TABLE", Nothing)
         End Try

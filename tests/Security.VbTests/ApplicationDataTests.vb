@@ -30,8 +30,24 @@ Public Class ApplicationDataTests
         Assert.True(data.Policies.AddNewPolicy("Maths Block", PolicyType.Block))
         data.Policies.GetPolicyDetails("Maths Block").AddBlockedItem(clsXMLSerialise.Serialise(BlockItem(data, "poker")))
         data.Policies.SaveChanges()
+        data.Groups.GetGroupDetails("Entire Network").AddGroupMember("alice", FilterType.Username)
+        data.Groups.SaveChanges()
 
         Dim reloaded As New clsApplicationData(True)
+        reloaded.LoadGroups("", False)
+        reloaded.LoadPolicies("", False)
+        Assert.Equal("poker", reloaded.Policies.GetPolicyDetails("Maths Block").BlockList.Single().ItemName)
+        Assert.Equal(data.Groups.GroupsMD5Hash, reloaded.Groups.GroupsMD5Hash)
+
+        ' Files another program holds open can't be read, and no defaults are saved over them.
+        Dim blocked As New clsApplicationData(True)
+        Using groups As New FileStream(data.TaltetraGroupsFilename.Replace("\"c, "/"c), FileMode.Open, FileAccess.ReadWrite, FileShare.None),
+              policies As New FileStream(data.TaltetraPoliciesFilename.Replace("\"c, "/"c), FileMode.Open, FileAccess.ReadWrite, FileShare.None)
+            blocked.LoadGroups("", False)
+            blocked.LoadPolicies("", False)
+        End Using
+        blocked.Groups.SaveChanges()
+        blocked.Policies.SaveChanges()
         reloaded.LoadGroups("", False)
         reloaded.LoadPolicies("", False)
         Assert.Equal("poker", reloaded.Policies.GetPolicyDetails("Maths Block").BlockList.Single().ItemName)
@@ -108,8 +124,10 @@ Public Class ApplicationDataTests
         Dim right As New AccessRight2(data, True)
         right.CanLockGroup = True
         right.CanUseExam = ExamType.OldExam
+        right.EntityName = "Smith, John"
         Dim copy As New AccessRight2(data, True)
         copy.SerializeAsString = right.SerializeAsString
+        Assert.Equal("Smith, John", copy.EntityName)
         Assert.True(copy.CanLockGroup)
         Assert.Equal(ExamType.OldExam, copy.CanUseExam)
         Assert.False(copy.CanBroadcast)
