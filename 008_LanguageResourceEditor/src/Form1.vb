@@ -6,7 +6,7 @@ Public Class Form1
     Private addedPhrases As New List(Of String)
 
     Private Sub AddChange(ByVal p_RowIndex As Integer, ByVal p_ColumnIndex As Integer, ByVal p_Text As String)
-        changes.Add(New clsChanges(p_RowIndex, p_ColumnIndex, p_Text))
+        changes.Add(New clsChanges(p_RowIndex, p_ColumnIndex, p_Text) With {.row = Grid.Rows(p_RowIndex)})
     End Sub
 
     Private Sub UndoChange()
@@ -19,12 +19,16 @@ Public Class Form1
         For count = 0 To selectedCells.Count - 1
             selectedCells(count).Selected = False
         Next
-        rowIndex = changes(changes.Count - 1).rowIndex
+        ' The row is looked up again, so a sort since the edit doesn't matter; a row deleted since
+        ' is no longer there (-1) and has nothing to restore.
+        rowIndex = Grid.Rows.IndexOf(changes(changes.Count - 1).row)
         columnIndex = changes(changes.Count - 1).columnIndex
         Text = changes(changes.Count - 1).Text
 
-        Grid.Rows(rowIndex).Cells(columnIndex).Value = Text
-        Grid.Rows(rowIndex).Cells(columnIndex).Selected = True
+        If rowIndex >= 0 Then
+            Grid.Rows(rowIndex).Cells(columnIndex).Value = Text
+            Grid.Rows(rowIndex).Cells(columnIndex).Selected = True
+        End If
 
         ' The most recent entry is removed only after it is restored, so undo works last-in,
         ' first-out.
@@ -36,6 +40,7 @@ Public Class Form1
     ''' </summary>
     Public Class clsChanges
         Public rowIndex As Integer
+        Public row As DataGridViewRow
         Public columnIndex As Integer
         Public Text As String
         Public Sub New(ByVal p_RowIndex As Integer, ByVal p_ColumnIndex As Integer, ByVal p_Text As String)
@@ -198,7 +203,7 @@ Public Class Form1
                 ' In the debug copy, translation columns are replaced by "*" and the upper-cased
                 ' example, so "Open file" becomes "*OPEN FILE".
                 If cell > 1 Then
-                    newRowFormat += "*" & CStr(Grid.Rows(row).Cells(1).Value).ToUpper & vbTab
+                    newRowFormat += "*" & UCase(CStr(Grid.Rows(row).Cells(1).Value)) & vbTab
                 Else
                     newRowFormat += Grid.Rows(row).Cells(cell).Value & vbTab
                 End If

@@ -67,6 +67,13 @@ Public Class LanguageResourceEditorTests
         Click(f, "Button2")
         Click(f, "Button1")
         Assert.StartsWith("Close" & vbTab & "Close" & vbTab & "Fermer" & vbTab & "Cerrar" & vbTab, File.ReadAllText(Beside("LanguageResources.txt")))
+        ' A sort by a column's header after the edit moves the row; the undo follows it.
+        Edit(f, 0, 2, "Fermez")
+        Grid(f).Sort(Grid(f).Columns(2), ComponentModel.ListSortDirection.Descending)
+        Click(f, "Button2")
+        Assert.Equal({"Close|Close|Fermer|Cerrar|Schließen|Fechar|关闭",
+                      "Open file|Open file|Ouvrir le fichier|Abrir archivo|Datei öffnen|Abrir ficheiro|打开文件",
+                      "Save {0} files|Save 3 files|||||"}, Table(f).OrderBy(Function(r) r, StringComparer.Ordinal))
     End Sub
 
     <Fact>
@@ -103,6 +110,16 @@ Public Class LanguageResourceEditorTests
         Click(f, "Button5")
         Assert.Equal({"Close", "Delete", "Open file", "Print", "Save 3 files", "Save {0} files"},
                      Grid(f).Rows.Cast(Of DataGridViewRow)().Where(Function(r) Not r.IsNewRow).Select(Function(r) CStr(r.Cells(0).Value)).OrderBy(Function(s) s, StringComparer.Ordinal))
+        ' An undo after the edited row is deleted changes no other row.
+        Edit(f, 0, 2, "Fermez")
+        Dim others = Table(f).Skip(1).ToArray()
+        Grid(f).Rows.RemoveAt(0)
+        Click(f, "Button2")
+        Assert.Equal(others, Table(f))
+        ' A row added in the grid with its phrase alone has no example, and Save still writes it.
+        Grid(f).Rows.Add("Undo")
+        Click(f, "Button1")
+        Assert.Contains("Undo" & vbTab & vbTab, File.ReadAllText(Beside("LanguageResources.txt")))
     End Sub
 
     <Fact>
