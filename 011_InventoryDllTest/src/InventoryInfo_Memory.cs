@@ -116,9 +116,7 @@ namespace InventoryDllTest
                 _strLabel = val;
             if (s == EInventoryItem_MEMORY.MANUFACTURER.ToString())
                 _strMan = val;
-            // A "MEMORYTYPE" key sets Model, not MemoryType; only the TYPE enum name reaches
-            // _strType.
-            if (s == EInventoryItem_MEMORY.MODEL.ToString() || s=="MEMORYTYPE")
+            if (s == EInventoryItem_MEMORY.MODEL.ToString())
                 _strModel = val;
             if (s == EInventoryItem_MEMORY.NAME.ToString())
                 _strName = val;
@@ -126,7 +124,8 @@ namespace InventoryDllTest
                 _strSerial = val;
             if (s == EInventoryItem_MEMORY.SPEED.ToString())
                 _strSpeed = val;
-            if (s == EInventoryItem_MEMORY.TYPE.ToString())
+            // "MEMORYTYPE" matches the "MemoryType" element name that CollectInfo writes.
+            if (s == EInventoryItem_MEMORY.TYPE.ToString() || s == "MEMORYTYPE")
                 _strType = val;
         }
 

@@ -88,6 +88,7 @@ public class InventoryTests : IDisposable
             "<ROOT name='PC1'><ITEM name='BIOS'><IdentificationCode>ID-7</IdentificationCode><ACPISUPPORT>True</ACPISUPPORT></ITEM>" +
             "<ITEM name='NETWORKADAPTER'><ELEMENT name='NETWORKADAPTER 1'><DefaultIPGateways><DefaultIPGateway_1>10.0.0.1</DefaultIPGateway_1></DefaultIPGateways>" +
             "<IPAddresses><Ip1>10.0.0.5</Ip1><Ip2>fe80::1</Ip2></IPAddresses><TcpNumConnections>50</TcpNumConnections></ELEMENT></ITEM>" +
+            "<ITEM name='MEMORY'><ELEMENT name='MEMORY 1'><MemoryType>DDR3</MemoryType></ELEMENT></ITEM>" +
             "<ITEM name='SYSTEMENCLOSURE'><NumberOfPowerCords>2</NumberOfPowerCords></ITEM>" +
             "<ITEM name='PRINTER'><TTOption>Download</TTOption></ITEM></ROOT>"));
         Assert.Equal("ID-7", inv.BIOS[0].IDCode);
@@ -95,6 +96,8 @@ public class InventoryTests : IDisposable
         Assert.Equal("10.0.0.1", inv.NetworkAdapter[0].DefaultIPGateways);
         Assert.Equal("10.0.0.5", inv.NetworkAdapter[0].IPAddress);
         Assert.Equal("50", inv.NetworkAdapter[0].TcpNumberOfConnections);
+        Assert.Equal("DDR3", inv.MemoryBank[0].MemoryType);
+        Assert.Equal("", inv.MemoryBank[0].Model);
         Assert.Equal("2", inv.SystemEnclosure[0].NumberOfPowerCords);
         Assert.Equal("Download", inv.Printer[0].TrueTypeOption);
     }
