@@ -113,7 +113,7 @@ Public Class clsExtractPlugIn
         If Me.DoesContentMatch("id=""im-plugin""", Me._strHTMLContent) = False Then
             Me._strScreenshotLink = ""
         Else
-            Me._strScreenshotLink = Me.GetSingleContent("id=""thumbnail""(.|\n)*?<img(.|\n)*?src=""(.*?)""", Me._strHTMLContent)
+            Me._strScreenshotLink = Me.GetSingleContent("id=""thumbnail""(?:.|\n)*?<img(?:.|\n)*?src=""(.*?)""", Me._strHTMLContent)
         End If
 
 
