@@ -28,12 +28,12 @@ Partial Public Class clsApplicationData
                         ' of the getter and read under its own length check. That way shorter,
                         ' older lines still load.
                         Dim lst() As String = value.Split(",".ToCharArray)
-                        ' A line longer than the 77 fields the getter writes holds a name with
-                        ' commas, so the fields from index 2 that make up the name are joined again.
-                        If lst.Length > 77 Then lst = lst.Take(2).Concat({String.Join(",", lst, 2, lst.Length - 76)}).Concat(lst.Skip(lst.Length - 74)).ToArray()
                         ' Indexes 0 to 73 are always present. A line with fewer than 74 fields is
                         ' skipped entirely and leaves every right as it was.
                         Dim c As Int32 = 74 'increment as new access rights are added
+                        ' A line longer than the c + 3 fields the getter writes holds a name with
+                        ' commas, so the fields from index 2 that make up the name are joined again.
+                        If lst.Length > c + 3 Then lst = lst.Take(2).Concat({String.Join(",", lst, 2, lst.Length - (c + 2))}).Concat(lst.Skip(lst.Length - c)).ToArray()
                         If lst.Length >= c Then
                             ' A field that CBool or Enum.Parse cannot convert throws partway
                             ' through, so the fields before it are already overwritten when the
