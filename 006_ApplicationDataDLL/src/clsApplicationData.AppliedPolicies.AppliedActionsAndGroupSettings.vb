@@ -286,10 +286,10 @@ Partial Public Class clsApplicationData
                                             ' There is no guard on the earlier value, so the last
                                             ' Wake_On_Lan item decides and a later inactive one
                                             ' turns wake-up off. The port changes only on an
-                                            ' active item, so it stays at 7 or at an earlier
-                                            ' active item's port.
+                                            ' active item with a numeric parameter, so it stays at
+                                            ' 7 or at an earlier such item's port.
                                             m_WakeUpComputers = IsSettingEnabledNow(l_SecondsTilEnd, y.PerformActionAt, y.PerformActionUntil)
-                                            If m_WakeUpComputers = True Then
+                                            If m_WakeUpComputers = True AndAlso IsNumeric(y.ActionParameters) Then
                                                 m_WakeOnLanPort = CInt(y.ActionParameters)
                                             End If
 

@@ -12,8 +12,8 @@ Partial Public Class clsApplicationData
     Public Sub LoadGroups(p_DownloadedData As String, p_ApplicationIsTaltetraClientApplication As Boolean)
         Dim lDataProtectionNeeded As Boolean
         Try
-            ' Anything escaping this block, including the lock itself, is handled by the outer
-            ' catch, which rebuilds and saves defaults without holding the lock.
+            ' Anything escaping this block is handled by the outer catch, which rebuilds and
+            ' saves defaults. A lock held elsewhere leaves the groups as they are.
             Using _TimedLock As TimedLock = TimedLock.Lock(m_LockObject, 10)
                 lDataProtectionNeeded = False
                 ' An empty download means nothing was provisioned, so the file on disk is used
@@ -43,15 +43,18 @@ Partial Public Class clsApplicationData
                     Catch ex As Exception
                         m_DebugLog.AddDebugLog(ex, "")
                     End Try
+                    Dim lGroups As clsGroups = m_Groups
                     Try
-                        ' GetType needs an existing m_Groups instance. If it is Nothing, or the
-                        ' data does not parse, the catch leaves an empty group list which is then
-                        ' still treated as loaded data.
+                        ' GetType needs an existing m_Groups instance. Data that does not parse
+                        ' gives an empty group list.
                         m_Groups = CType(clsXMLSerialise.DeSerialise(p_DownloadedData, m_Groups.GetType), clsGroups)
                     Catch ex As Exception
                         m_Groups = New clsGroups
                         m_DebugLog.AddDebugLog(ex, "")
                     End Try
+                    ' With no groups read, the groups loaded before stay, and nothing is saved or
+                    ' hashed.
+                    If m_Groups.GroupsList.Count = 0 Then m_Groups = lGroups : Exit Sub
                     m_Groups.RemoveDuplicateGroupsAndNullUsers()
                     If p_ApplicationIsTaltetraClientApplication Then m_Groups.SetApplicationIsTaltetraClientApplication()
                     m_Groups.SetReferenceToApplicationData(Me)
@@ -74,6 +77,8 @@ Partial Public Class clsApplicationData
                     m_Groups.CreateDefaultGroupsAndSave()
                 End If
             End Using  'Lock Released
+        Catch ex As modTimeLock.LockTimeoutException
+            m_DebugLog.AddDebugLog(ex, "")
         Catch ex As Exception
             Try
                 m_DebugLog.AddDebugLog(ex, "")
@@ -120,14 +125,15 @@ Partial Public Class clsApplicationData
                         If m_CompressApplicationData Then p_DownloadedData = clsUtils.DecompressStringToUTF8String(p_DownloadedData)
                     Catch ex As Exception
                     End Try
+                    Dim lPolicies As clsPolicies = m_Policies
                     Try
                         ' GetType is called on the current instance, so m_Policies must already
                         ' hold one. If it is Nothing, the catch below replaces it with empty
                         ' policies and the legacy retry never runs.
                         m_Policies = CType(clsXMLSerialise.DeSerialise(p_DownloadedData, m_Policies.GetType), clsPolicies)
-                        ' The retry happens only when Deserialise returns Nothing; an exception
-                        ' skips it and goes straight to empty policies.
-                        If m_Policies Is Nothing Then
+                        ' Data that does not parse gives empty policies or Nothing, and is tried
+                        ' again in the older format; an exception skips the retry.
+                        If m_Policies Is Nothing OrElse m_Policies.PolicyList.Count = 0 Then
                             'Older settings store the allowed flags as numbers, so convert them and try again
                             p_DownloadedData = Replace(p_DownloadedData, "<AllowedCaption>0</AllowedCaption>", "<AllowedCaption>No</AllowedCaption>")
                             p_DownloadedData = Replace(p_DownloadedData, "<AllowedCaption>1</AllowedCaption>", "<AllowedCaption>Yes</AllowedCaption>")
@@ -153,6 +159,9 @@ Partial Public Class clsApplicationData
                     ' The retry can also return Nothing, so this guarantees an instance before the
                     ' calls below.
                     If m_Policies Is Nothing Then m_Policies = New clsPolicies
+                    ' With no policies read, the policies loaded before stay, and nothing is
+                    ' saved or hashed.
+                    If m_Policies.PolicyList.Count = 0 Then m_Policies = lPolicies : Exit Sub
                     If p_ApplicationIsTaltetraClientApplication Then m_Policies.SetApplicationIsTaltetraClientApplication()
                     m_Policies.SetReferenceToApplicationData(Me)
                     m_Policies.ChangesNeedSaving = True
@@ -172,6 +181,8 @@ Partial Public Class clsApplicationData
                     m_Policies.CreateDefaultPoliciesAndSave()
                 End If
             End Using  'Lock Released
+        Catch ex As modTimeLock.LockTimeoutException
+            m_DebugLog.AddDebugLog(ex, "")
         Catch ex As Exception
             Try
                 m_DebugLog.AddDebugLog(ex, "")
@@ -187,8 +198,8 @@ Partial Public Class clsApplicationData
                 m_DebugLog.AddDebugLog(ex, "")
             End Try
         End Try
-        ' Runs after the lock is released and on every path but an unreadable file, including
-        ' defaults. An exception from any item stops the remaining items without being logged.
+        ' Runs after the lock is released and on every path but unreadable or unparsed data,
+        ' including defaults. An exception from any item stops the remaining items without being logged.
         Try
             For Each lPolicy In m_Policies.PolicyList
                 For Each lBlockListItem In lPolicy.BlockList
@@ -469,9 +480,9 @@ Partial Public Class clsApplicationData
                                         If lGroup.isGroupPolicyActiveNow(.Policies.PolicyList(PolicyNumber).PolicyName, lTaltetraTimeNow) = True Then
                                             AddGroupToWakeOnLan(lActionListItem.PerformActionAt, lGroup.GroupNameAndType.GroupName)
                                             ' Each matching action overwrites the port, so the
-                                            ' last match wins. A non-numeric parameter makes CInt
-                                            ' throw, which ends the whole refresh.
-                                            m_WakeOnLanPort = CInt(lActionListItem.ActionParameters)
+                                            ' last match wins. An empty or non-numeric parameter
+                                            ' leaves the port as it is.
+                                            If IsNumeric(lActionListItem.ActionParameters) Then m_WakeOnLanPort = CInt(lActionListItem.ActionParameters)
                                         End If
                                     Next
                                 End If

@@ -28,12 +28,16 @@ Public Class ApplicationDataJobsTests
         data.Policies.GetPolicyDetails("No web").AddActionItem(clsXMLSerialise.Serialise(New clsApplicationData.clsPolicies.clsPolicy.clsActionListItem(data, PolicyActionType.Disable_Internet, -1, -1, "", "test")))
         data.Policies.AddNewPolicy("Quiet desktop", PolicyType.Setting)
         data.Policies.GetPolicyDetails("Quiet desktop").AddSettingItem(clsXMLSerialise.Serialise(New clsApplicationData.clsPolicies.clsPolicy.clsSettingListItem(data, GroupSettingType.HideWorkstationIcon, "", "test")))
+        ' A wake-on-LAN action without a port doesn't stop the actions of the policies after it.
+        data.Policies.AddNewPolicy("A wake", PolicyType.Action)
+        data.Policies.GetPolicyDetails("A wake").AddActionItem(clsXMLSerialise.Serialise(New clsApplicationData.clsPolicies.clsPolicy.clsActionListItem(data, PolicyActionType.Wake_On_Lan, -1, -1, "", "test")))
         Dim group As New clsApplicationData.clsGroups.clsGroup
         group.SetReferenceToApplicationData(data)
         group.GroupNameAndType.GroupName = "Science"
         group.GroupNameAndType.GroupType = GroupType.UserGroup
         data.Groups.AddNewGroup(group)
         group.AddGroupMember("alice", FilterType.Username)
+        group.AddGroupPolicy("A wake", PolicyState.Enabled)
         group.AddGroupPolicy("No web", PolicyState.Enabled)
         group.AddGroupPolicy("Quiet desktop", PolicyState.Enabled)
 
@@ -230,6 +234,15 @@ Public Class ApplicationDataJobsTests
         Dim wake = data.WakeOnLanTimes.WakeOnLanTimesList.Single()
         Assert.Equal(480, wake.TimeToWakeUp)
         Assert.Equal({"Entire Network"}, wake.GroupsToWakeUp)
+        Assert.Equal(9, data.WakeOnLanTimes.WakeOnLanPort)
+
+        ' An action without a port adds its time and the refresh goes on to the next policy.
+        Assert.True(data.Policies.AddNewPolicy("Early wake", PolicyType.Action))
+        item = New clsApplicationData.clsPolicies.clsPolicy.clsActionListItem(data, PolicyActionType.Wake_On_Lan, 420, 420, "", "test")
+        Assert.True(data.Policies.GetPolicyDetails("Early wake").AddActionItem(clsXMLSerialise.Serialise(item)))
+        data.Groups.GetGroupDetails("Entire Network").AddGroupPolicy("Early wake", PolicyState.Enabled)
+        data.WakeOnLanTimes.RefreshWakeOnLanTimes()
+        Assert.Equal({420, 480}, data.WakeOnLanTimes.WakeOnLanTimesList.Select(Function(w) w.TimeToWakeUp))
         Assert.Equal(9, data.WakeOnLanTimes.WakeOnLanPort)
     End Sub
 

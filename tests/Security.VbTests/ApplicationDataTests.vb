@@ -52,6 +52,16 @@ Public Class ApplicationDataTests
         reloaded.LoadPolicies("", False)
         Assert.Equal("poker", reloaded.Policies.GetPolicyDetails("Maths Block").BlockList.Single().ItemName)
         Assert.Equal(data.Groups.GroupsMD5Hash, reloaded.Groups.GroupsMD5Hash)
+
+        ' Downloaded data that does not parse leaves the loaded groups and policies, and their files.
+        reloaded.LoadGroups("not groups", False)
+        reloaded.LoadPolicies("not policies", False)
+        Assert.NotNull(reloaded.Policies.GetPolicyDetails("Maths Block"))
+        Dim fromDisk As New clsApplicationData(True)
+        fromDisk.LoadGroups("", False)
+        fromDisk.LoadPolicies("", False)
+        Assert.NotNull(fromDisk.Policies.GetPolicyDetails("Maths Block"))
+        Assert.Equal(data.Groups.GroupsMD5Hash, fromDisk.Groups.GroupsMD5Hash)
     End Sub
 
     <Fact>
