@@ -101,11 +101,11 @@ Public Class clsRoomBooking
 
 #Region "Adding Events"
 
-    Private Sub AddResetEvent(ByRef reservation As clsReservation)
+    Private Sub AddResetEvent(ByRef reservation As clsReservation, ByVal resetAt As Date)
         Dim appEvent As New roomEvent
         appEvent.type = eventType.resetReservations
-        appEvent.startTime = DateTime.Now.TimeOfDay
-        appEvent.startDate = DateTime.Now.Date.AddDays(14)  'booking time so far in the future only way to reset
+        appEvent.startTime = resetAt.TimeOfDay
+        appEvent.startDate = resetAt.Date  'the events are rebuilt when the booking comes within the caller's cutoff
         appEvent.reservationAsString = reservation.ReservationAsString
         m_eventQueue.Enqueue(appEvent)
 
@@ -180,7 +180,7 @@ Public Class clsRoomBooking
             'just pick up the next one
             'exit from this loop once I've found one
             If localReservation.GetReservedDate + (localReservation.GetStartTime) > currentDateTime.AddDays(14) Then
-                AddResetEvent(localReservation)
+                AddResetEvent(localReservation, currentDateTime.AddDays(14))
                 Exit For
             End If
 
@@ -281,7 +281,7 @@ Public Class clsRoomBooking
                 'just pick up the next one
                 'exit from this loop once I've found one
                 If localReservation.GetReservedDate + (localReservation.GetStartTime) > currentDateTime.AddMinutes(5) Then
-                    AddResetEvent(localReservation)
+                    AddResetEvent(localReservation, (localReservation.GetReservedDate + localReservation.GetStartTime).AddMinutes(-5))
                     Exit For
                 End If
 
@@ -475,7 +475,7 @@ Public Class clsRoomBooking
 
                         Case eventType.warnBeforeLogOff
 
-                            Dim commandString As String = "WARNLOGOFF" & Convert.ToChar(1) & eventToProcess.endTime.TotalMilliseconds & Convert.ToChar(2) & eventToProcess.reserverationPassword _
+                            Dim commandString As String = "WARNLOGOFF" & Convert.ToChar(1) & CInt((eventToProcess.endTime - Now.TimeOfDay).TotalMilliseconds) & Convert.ToChar(2) & eventToProcess.reserverationPassword _
                                                       & Convert.ToChar(2) & eventToProcess.overridePassword & Convert.ToChar(2) & eventToProcess.reservationAsString
                             MessageFunction(commandString)
 
@@ -517,10 +517,14 @@ Public Class clsRoomBooking
                 End If
             End If
 
-            If m_eventQueue.Count > 0 Then
-                SetTimerForEvent(m_eventQueue.Peek.startDate, m_eventQueue.Peek.startTime)
-                m_eventTimer.Start()
-            End If
+            ' A head already passed runs at once while its minute is still the current one, as
+            ' a booking's reserve at the instant the one before it times out. One passed before
+            ' that, as after a resume from sleep, is dropped and the next one is timed.
+            While m_eventQueue.Count > 0 AndAlso Not SetTimerForEvent(m_eventQueue.Peek.startDate, m_eventQueue.Peek.startTime)
+                If m_eventQueue.Peek.startDate = Now.Date AndAlso CInt(m_eventQueue.Peek.startTime.TotalMinutes) = CInt(Now.TimeOfDay.TotalMinutes) Then m_eventTimer.Interval = 1 : Exit While
+                m_eventQueue.Dequeue()
+            End While
+            If m_eventQueue.Count > 0 Then m_eventTimer.Start()
 
         Catch ex As Exception
             clsUtils.LogToFile("Process Current Event = " & ex.ToString, "c:\reservations.txt")

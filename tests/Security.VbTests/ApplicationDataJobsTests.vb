@@ -118,6 +118,25 @@ Public Class ApplicationDataJobsTests
         Dim left = CDbl(messages.Single().Split(Chr(1), Chr(2))(1))
         Assert.InRange(left, 1, 30000)
 
+        ' On the timer, a queued warning says how many milliseconds are left, and a booking more
+        ' than 5 minutes away is taken up when it comes within them.
+        messages.Clear()
+        now = DateTime.Now
+        Dim warned As New Reservation(now.TimeOfDay.Subtract(TimeSpan.FromMinutes(30)), now.TimeOfDay.Add(TimeSpan.FromSeconds(603)), now.Date, -1, "pw", BookingType.Single_PC, "a@b", "alice", "ov", 10, "PC1")
+        Dim warning As New clsRoomBooking(send)
+        warning.UpdateReservations(clsXMLSerialise.Serialise(New List(Of Reservation) From {warned}), False)
+        Dim upcoming As New Reservation(now.TimeOfDay.Add(TimeSpan.FromSeconds(303)), now.TimeOfDay.Add(TimeSpan.FromHours(1)), now.Date, -1, "pw", BookingType.Single_PC, "a@b", "bob", "ov", 10, "PC1")
+        Dim waiting As New clsRoomBooking(send)
+        waiting.UpdateReservations(clsXMLSerialise.Serialise(New List(Of Reservation) From {upcoming}), False)
+        Dim due = DateTime.Now.AddSeconds(10)
+        While messages.Count < 2 AndAlso DateTime.Now < due
+            Thread.Sleep(100)
+        End While
+        Assert.InRange(CDbl(messages.Single(Function(m) m.StartsWith("WARNLOGOFF")).Split(Chr(1), Chr(2))(1)), 1, 600000)
+        Assert.Contains(messages, Function(m) m.StartsWith("WARNUPCOMINGBOOKING"))
+        warning.ClearAndStop()
+        waiting.ClearAndStop()
+
         ' A drop-in session granted by the server logs off on the timer when its time is up.
         messages.Clear()
         client.SetUpDropInUserSession("True" & Chr(2) & "1500")
