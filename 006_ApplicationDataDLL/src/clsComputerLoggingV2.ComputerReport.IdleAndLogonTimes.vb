@@ -522,11 +522,14 @@ Partial Public Class clsComputerLoggingV2
                         End If
                     Next
 
-                    ' The divisor is UserLogons.Count, which includes placeholder entries with
-                    ' TotalTime 0, not UserLogonsCount. For example, 60 and 30 plus one
-                    ' placeholder give 90 / 3 = 30. "/" works in Double, so with no logons the
-                    ' result is NaN rather than an exception.
-                    AverageUserLoggedOnTime = TotalUsersLoggedOnTime / UserLogons.Count
+                    ' The divisor is UserLogonsCount, which leaves out the placeholder entries. For
+                    ' example, 60 and 30 plus one placeholder give 90 / 2 = 45. With no logons the
+                    ' average is zero.
+                    If UserLogonsCount > 0 Then
+                        AverageUserLoggedOnTime = TotalUsersLoggedOnTime / UserLogonsCount
+                    Else
+                        AverageUserLoggedOnTime = 0
+                    End If
 
                 End Sub
 
