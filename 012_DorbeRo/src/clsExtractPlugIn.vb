@@ -119,65 +119,65 @@ Public Class clsExtractPlugIn
 
         'Extract Latest News
         objExtractedContent = New clsExtractedPlugInContent("messenger-latestnews")
-        objExtractedContent.AddContent(Me.ExtractField("id=""messenger-latestnews""(.|\n)*?<ul(.|\n)*?>", Me._strHTMLContent))
+        objExtractedContent.AddContent(Me.ExtractField("id=""messenger-latestnews""(?:.|\n)*?<ul(?:.|\n)*?>((?:.|\n)*?)</ul>", Me._strHTMLContent))
         arsContent.Add(objExtractedContent)
 
         'Extract the Links "a"
-        Me.strTempContent = Me.GetSingleContent("id=""links_list""(.|\n)*?<ul(.|\n)*?>(.|\n)*?</ul>", Me._strHTMLContent) + ControlChars.CrLf + ControlChars.CrLf
+        Me.strTempContent = Me.GetSingleContent("id=""links_list""(?:.|\n)*?<ul(?:.|\n)*?>((?:.|\n)*?)</ul>", Me._strHTMLContent) + ControlChars.CrLf + ControlChars.CrLf
 
         Me.strTempContent = Me.StripTagFromContent("<li>", Me.strTempContent)
         Me.strTempContent = Me.StripTagFromContent("</li>", Me.strTempContent)
 
         objExtractedContent = New clsExtractedPlugInContent("messenger-links")
-        objExtractedContent.AddContent(Me.ExtractField("<a(.|\n)*?>(.|\n)*?</a>", Me.strTempContent))
+        objExtractedContent.AddContent(Me.ExtractField("<a(?:.|\n)*?>((?:.|\n)*?)</a>", Me.strTempContent))
         arsContent.Add(objExtractedContent)
 
         'Extract the Divider
-        Me.strTempContent = Me.GetSingleContent("id=""divider_list""(.|\n)*?<ul(.|\n)*?>(.|\n)*?</ul>", Me._strHTMLContent) + ControlChars.CrLf + ControlChars.CrLf
+        Me.strTempContent = Me.GetSingleContent("id=""divider_list""(?:.|\n)*?<ul(?:.|\n)*?>((?:.|\n)*?)</ul>", Me._strHTMLContent) + ControlChars.CrLf + ControlChars.CrLf
         Me.strTempContent = Me.StripTagFromContent("<li>", Me.strTempContent)
         Me.strTempContent = Me.StripTagFromContent("</li>", Me.strTempContent)
         objExtractedContent = New clsExtractedPlugInContent("messenger-divider")
-        objExtractedContent.AddContent(Me.ExtractField("<p>(.|\n)*?</p>", Me.strTempContent))
+        objExtractedContent.AddContent(Me.ExtractField("<p>((?:.|\n)*?)</p>", Me.strTempContent))
         arsContent.Add(objExtractedContent)
 
         ''Extract WhatsNew
-        Me.strTempContent = Me.GetSingleContent("id=""whatsnew_list""(.|\n)*?<ul(.|\n)*?>(.|\n)*?</ul>", Me._strHTMLContent) + ControlChars.CrLf + ControlChars.CrLf
+        Me.strTempContent = Me.GetSingleContent("id=""whatsnew_list""(?:.|\n)*?<ul(?:.|\n)*?>((?:.|\n)*?)</ul>", Me._strHTMLContent) + ControlChars.CrLf + ControlChars.CrLf
         Me.strTempContent = Me.StripTagFromContent("<li>", Me.strTempContent)
         Me.strTempContent = Me.StripTagFromContent("</li>", Me.strTempContent)
         objExtractedContent = New clsExtractedPlugInContent("messenger-whatsnew")
-        objExtractedContent.AddContent(Me.ExtractField("<p>(.|\n)*?</p>", Me.strTempContent))
+        objExtractedContent.AddContent(Me.ExtractField("<p>((?:.|\n)*?)</p>", Me.strTempContent))
         arsContent.Add(objExtractedContent)
 
         ''Extract ImproveIs
-        Me.strTempContent = Me.GetSingleContent("id=""improveis_list""(.|\n)*?<ul(.|\n)*?>(.|\n)*?</ul>", Me._strHTMLContent) + ControlChars.CrLf + ControlChars.CrLf
+        Me.strTempContent = Me.GetSingleContent("id=""improveis_list""(?:.|\n)*?<ul(?:.|\n)*?>((?:.|\n)*?)</ul>", Me._strHTMLContent) + ControlChars.CrLf + ControlChars.CrLf
         Me.strTempContent = Me.StripTagFromContent("<li>", Me.strTempContent)
         Me.strTempContent = Me.StripTagFromContent("</li>", Me.strTempContent)
         objExtractedContent = New clsExtractedPlugInContent("messenger-improveis")
-        objExtractedContent.AddContent(Me.ExtractField("<p>(.|\n)*?</p>", Me.strTempContent))
+        objExtractedContent.AddContent(Me.ExtractField("<p>((?:.|\n)*?)</p>", Me.strTempContent))
         arsContent.Add(objExtractedContent)
 
         ''Extract GetInc
-        Me.strTempContent = Me.GetSingleContent("id=""getinv_list""(.|\n)*?<ul(.|\n)*?>(.|\n)*?</ul>", Me._strHTMLContent) + ControlChars.CrLf + ControlChars.CrLf
+        Me.strTempContent = Me.GetSingleContent("id=""getinv_list""(?:.|\n)*?<ul(?:.|\n)*?>((?:.|\n)*?)</ul>", Me._strHTMLContent) + ControlChars.CrLf + ControlChars.CrLf
         Me.strTempContent = Me.StripTagFromContent("<li>", Me.strTempContent)
         Me.strTempContent = Me.StripTagFromContent("</li>", Me.strTempContent)
         objExtractedContent = New clsExtractedPlugInContent("messenger-getinv")
-        objExtractedContent.AddContent(Me.ExtractField("<p>(.|\n)*?</p>", Me.strTempContent))
+        objExtractedContent.AddContent(Me.ExtractField("<p>((?:.|\n)*?)</p>", Me.strTempContent))
         arsContent.Add(objExtractedContent)
 
         ''Extract IncResTime
-        Me.strTempContent = Me.GetSingleContent("id=""increstime_list""(.|\n)*?<ul(.|\n)*?>(.|\n)*?</ul>", Me._strHTMLContent) + ControlChars.CrLf + ControlChars.CrLf
+        Me.strTempContent = Me.GetSingleContent("id=""increstime_list""(?:.|\n)*?<ul(?:.|\n)*?>((?:.|\n)*?)</ul>", Me._strHTMLContent) + ControlChars.CrLf + ControlChars.CrLf
         Me.strTempContent = Me.StripTagFromContent("<li>", Me.strTempContent)
         Me.strTempContent = Me.StripTagFromContent("</li>", Me.strTempContent)
         objExtractedContent = New clsExtractedPlugInContent("messenger-increstime")
-        objExtractedContent.AddContent(Me.ExtractField("<p>(.|\n)*?</p>", Me.strTempContent))
+        objExtractedContent.AddContent(Me.ExtractField("<p>((?:.|\n)*?)</p>", Me.strTempContent))
         arsContent.Add(objExtractedContent)
 
         ''Extract ShalPing
-        Me.strTempContent = Me.GetSingleContent("id=""shalping_list""(.|\n)*?<ul(.|\n)*?>(.|\n)*?</ul>", Me._strHTMLContent) + ControlChars.CrLf + ControlChars.CrLf
+        Me.strTempContent = Me.GetSingleContent("id=""shalping_list""(?:.|\n)*?<ul(?:.|\n)*?>((?:.|\n)*?)</ul>", Me._strHTMLContent) + ControlChars.CrLf + ControlChars.CrLf
         Me.strTempContent = Me.StripTagFromContent("<li>", Me.strTempContent)
         Me.strTempContent = Me.StripTagFromContent("</li>", Me.strTempContent)
         objExtractedContent = New clsExtractedPlugInContent("messenger-shalping")
-        objExtractedContent.AddContent(Me.ExtractField("<p>(.|\n)*?</p>", Me.strTempContent))
+        objExtractedContent.AddContent(Me.ExtractField("<p>((?:.|\n)*?)</p>", Me.strTempContent))
         arsContent.Add(objExtractedContent)
 
         ''Extract Advertisement
