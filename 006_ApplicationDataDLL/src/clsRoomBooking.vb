@@ -141,8 +141,10 @@ Public Class clsRoomBooking
         Try
 
             Dim bookingDateTime As Date = bookingDate.Add(bookingTime)
-            ' False tells ProcessEventsForTimer to drop this event and try the next one.
-            If bookingDateTime < Now Then Return False
+            ' False tells ProcessEventsForTimer to drop this event and try the next one, as after
+            ' a resume from sleep. An event passed in the minute that is still the current one, as
+            ' a booking's reserve at the instant the one before it times out, is due at once.
+            If bookingDateTime < Now AndAlso Not (bookingDate = Now.Date AndAlso CInt(bookingTime.TotalMinutes) = CInt(Now.TimeOfDay.TotalMinutes)) Then Return False
             Dim timeLeft As Double = (bookingDateTime - Now).TotalMilliseconds
             If timeLeft > 0 Then
                 ' System.Timers.Timer accepts an interval above zero and no larger than
@@ -150,7 +152,7 @@ Public Class clsRoomBooking
                 ' ms and fits. An exception here is logged and the function still returns True.
                 m_eventTimer.Interval = timeLeft
             Else
-                Return False
+                m_eventTimer.Interval = 1
             End If
 
         Catch ex As Exception
@@ -453,7 +455,7 @@ Public Class clsRoomBooking
             ' An event runs only when its date is today and its start minute, rounded with CInt,
             ' equals the current minute. For example, 12:30:00 is minute 750, and a firing at
             ' 12:29:40 gives 749.67, which also rounds to 750. If nothing matches, the event stays
-            ' at the head and the timer is armed for it again below.
+            ' at the head and the timer is armed for it again below, or it is dropped once passed.
             If eventToProcess.startDate = Now.Date Then
 
                 If CInt(eventToProcess.startTime.TotalMinutes) = CInt(Now.TimeOfDay.TotalMinutes) Then
@@ -517,14 +519,9 @@ Public Class clsRoomBooking
                 End If
             End If
 
-            ' A head already passed runs at once while its minute is still the current one, as
-            ' a booking's reserve at the instant the one before it times out. One passed before
-            ' that, as after a resume from sleep, is dropped and the next one is timed.
-            While m_eventQueue.Count > 0 AndAlso Not SetTimerForEvent(m_eventQueue.Peek.startDate, m_eventQueue.Peek.startTime)
-                If m_eventQueue.Peek.startDate = Now.Date AndAlso CInt(m_eventQueue.Peek.startTime.TotalMinutes) = CInt(Now.TimeOfDay.TotalMinutes) Then m_eventTimer.Interval = 1 : Exit While
-                m_eventQueue.Dequeue()
-            End While
-            If m_eventQueue.Count > 0 Then m_eventTimer.Start()
+            If m_eventQueue.Count > 0 Then
+                ProcessEventsForTimer()
+            End If
 
         Catch ex As Exception
             clsUtils.LogToFile("Process Current Event = " & ex.ToString, "c:\reservations.txt")
